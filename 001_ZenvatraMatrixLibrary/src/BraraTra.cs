@@ -1,0 +1,426 @@
+using System.Runtime.InteropServices;
+using System.Security;
+
+/// <summary>
+/// Native entry points used by the library. These are the C runtime allocation and exception
+/// helpers, the OpenMP runtime helpers, and the BLAS/LAPACK routines from the Math Kernel Library.
+/// All of them use the cdecl calling convention.
+/// </summary>
+internal class Module
+{
+	/// <summary>
+	/// SuppressUnmanagedCodeSecurity skips the runtime's security stack walk on each native call.
+	/// This lowers the cost of frequent calls into the numeric routines.
+	/// </summary>
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void* @new(uint p0);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void delete(void* p0);
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern int __CxxRegisterExceptionObject(void* p0, void* p1);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void __CxxUnregisterExceptionObject(void* p0, int p1);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern int __CxxDetectRethrow(void* p0);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern int __CxxExceptionFilter(void* p0, void* p1, int p2, void* p3);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern int __CxxQueryExceptionSize();
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("libiomp5md.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern int _DllMainCRTStartup(void* p0, uint p1, void* p2);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("libiomp5md.dll", CallingConvention=CallingConvention.Cdecl)]
+	public static extern void Sleep(uint p0);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("libiomp5md.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern int InterlockedExchange(int* p0, int p1);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("libiomp5md.dll", CallingConvention=CallingConvention.Cdecl)]
+	public static extern uint GetCurrentThreadId();
+
+	/// <summary>
+	/// The LAPACK and BLAS Fortran-style routines take every argument by reference, including
+	/// sizes, leading dimensions and option characters. That is why the scalars here are pointers
+	/// and the option flags are sbyte pointers to single characters.
+	/// </summary>
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zgemm(sbyte* p0, sbyte* p1, int* p2, int* p3, int* p4, _MKL_Complex16* p5, _MKL_Complex16* p6, int* p7, _MKL_Complex16* p8, int* p9, _MKL_Complex16* p10, _MKL_Complex16* p11, int* p12);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zpotri(sbyte* p0, int* p1, _MKL_Complex16* p2, int* p3, int* p4);
+
+	/// <summary>
+	/// zpotrf and dpotrf report their status through the last int pointer. Zero means success, a
+	/// negative value marks an illegal argument, and a positive value means the matrix is not
+	/// positive definite. This is the convention the inf field follows.
+	/// </summary>
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zpotrf(sbyte* p0, int* p1, _MKL_Complex16* p2, int* p3, int* p4);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zpotrs(sbyte* p0, int* p1, int* p2, _MKL_Complex16* p3, int* p4, _MKL_Complex16* p5, int* p6, int* p7);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zdotc(_MKL_Complex16* p0, int* p1, _MKL_Complex16* p2, int* p3, _MKL_Complex16* p4, int* p5);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zdotu(_MKL_Complex16* p0, int* p1, _MKL_Complex16* p2, int* p3, _MKL_Complex16* p4, int* p5);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern double zlange(sbyte* p0, int* p1, int* p2, _MKL_Complex16* p3, int* p4, double* p5);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zgeqrf(int* p0, int* p1, _MKL_Complex16* p2, int* p3, _MKL_Complex16* p4, _MKL_Complex16* p5, int* p6, int* p7);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zgeqp3(int* p0, int* p1, _MKL_Complex16* p2, int* p3, int* p4, _MKL_Complex16* p5, _MKL_Complex16* p6, int* p7, double* p8, int* p9);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zungqr(int* p0, int* p1, int* p2, _MKL_Complex16* p3, int* p4, _MKL_Complex16* p5, _MKL_Complex16* p6, int* p7, int* p8);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zunmqr(sbyte* p0, sbyte* p1, int* p2, int* p3, int* p4, _MKL_Complex16* p5, int* p6, _MKL_Complex16* p7, _MKL_Complex16* p8, int* p9, _MKL_Complex16* p10, int* p11, int* p12);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zgesdd(sbyte* p0, int* p1, int* p2, _MKL_Complex16* p3, int* p4, double* p5, _MKL_Complex16* p6, int* p7, _MKL_Complex16* p8, int* p9, _MKL_Complex16* p10, int* p11, double* p12, int* p13, int* p14);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zheev(sbyte* p0, sbyte* p1, int* p2, _MKL_Complex16* p3, int* p4, double* p5, _MKL_Complex16* p6, int* p7, double* p8, int* p9);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zgeevx(sbyte* p0, sbyte* p1, sbyte* p2, sbyte* p3, int* p4, _MKL_Complex16* p5, int* p6, _MKL_Complex16* p7, _MKL_Complex16* p8, int* p9, _MKL_Complex16* p10, int* p11, int* p12, int* p13, double* p14, double* p15, double* p16, double* p17, _MKL_Complex16* p18, int* p19, double* p20, int* p21);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dpotrf(sbyte* p0, int* p1, double* p2, int* p3, int* p4);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern double dlange(sbyte* p0, int* p1, int* p2, double* p3, int* p4, double* p5);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dgeqrf(int* p0, int* p1, double* p2, int* p3, double* p4, double* p5, int* p6, int* p7);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dgeqp3(int* p0, int* p1, double* p2, int* p3, int* p4, double* p5, double* p6, int* p7, int* p8);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dorgqr(int* p0, int* p1, int* p2, double* p3, int* p4, double* p5, double* p6, int* p7, int* p8);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dormqr(sbyte* p0, sbyte* p1, int* p2, int* p3, int* p4, double* p5, int* p6, double* p7, double* p8, int* p9, double* p10, int* p11, int* p12);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dgesdd(sbyte* p0, int* p1, int* p2, double* p3, int* p4, double* p5, double* p6, int* p7, double* p8, int* p9, double* p10, int* p11, int* p12, int* p13);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dsyev(sbyte* p0, sbyte* p1, int* p2, double* p3, int* p4, double* p5, double* p6, int* p7, int* p8);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dgeevx(sbyte* p0, sbyte* p1, sbyte* p2, sbyte* p3, int* p4, double* p5, int* p6, double* p7, double* p8, double* p9, int* p10, double* p11, int* p12, int* p13, int* p14, double* p15, double* p16, double* p17, double* p18, double* p19, int* p20, int* p21, int* p22);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dgelqf(int* p0, int* p1, double* p2, int* p3, double* p4, double* p5, int* p6, int* p7);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dorglq(int* p0, int* p1, int* p2, double* p3, int* p4, double* p5, double* p6, int* p7, int* p8);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dormlq(sbyte* p0, sbyte* p1, int* p2, int* p3, int* p4, double* p5, int* p6, double* p7, double* p8, int* p9, double* p10, int* p11, int* p12);
+
+	/// <summary>
+	/// The cblas_ functions take sizes and strides by value, unlike the Fortran-style routines
+	/// above. cblas_idamax returns a zero-based index.
+	/// </summary>
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern uint cblas_idamax(int p0, double* p1, int p2);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void cblas_dswap(int p0, double* p1, int p2, double* p3, int p4);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void cblas_dscal(int p0, double p1, double* p2, int p3);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void cblas_zswap(int p0, void* p1, int p2, void* p3, int p4);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void cblas_zcopy(int p0, void* p1, int p2, void* p3, int p4);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void cblas_zscal(int p0, void* p1, void* p2, int p3);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void cblas_zdscal(int p0, double p1, void* p2, int p3);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern double cblas_ddot(int p0, double* p1, int p2, double* p3, int p4);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern double cblas_dnrm2(int p0, double* p1, int p2);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern double cblas_dasum(int p0, double* p1, int p2);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void cblas_dcopy(int p0, double* p1, int p2, double* p3, int p4);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern double cblas_dznrm2(int p0, void* p1, int p2);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern double cblas_dzasum(int p0, void* p1, int p2);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dgemm(sbyte* p0, sbyte* p1, int* p2, int* p3, int* p4, double* p5, double* p6, int* p7, double* p8, int* p9, double* p10, double* p11, int* p12);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dpotrs(sbyte* p0, int* p1, int* p2, double* p3, int* p4, double* p5, int* p6, int* p7);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dpotri(sbyte* p0, int* p1, double* p2, int* p3, int* p4);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zunglq(int* p0, int* p1, int* p2, _MKL_Complex16* p3, int* p4, _MKL_Complex16* p5, _MKL_Complex16* p6, int* p7, int* p8);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zgelqf(int* p0, int* p1, _MKL_Complex16* p2, int* p3, _MKL_Complex16* p4, _MKL_Complex16* p5, int* p6, int* p7);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void zunmlq(sbyte* p0, sbyte* p1, int* p2, int* p3, int* p4, _MKL_Complex16* p5, int* p6, _MKL_Complex16* p7, _MKL_Complex16* p8, int* p9, _MKL_Complex16* p10, int* p11, int* p12);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dladiv(double* p0, double* p1, double* p2, double* p3, double* p4, double* p5);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern double dlapy2(double* p0, double* p1);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void ztrsm(sbyte* p0, sbyte* p1, sbyte* p2, sbyte* p3, int* p4, int* p5, _MKL_Complex16* p6, _MKL_Complex16* p7, int* p8, _MKL_Complex16* p9, int* p10);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void dtrsm(sbyte* p0, sbyte* p1, sbyte* p2, sbyte* p3, int* p4, int* p5, double* p6, double* p7, int* p8, double* p9, int* p10);
+
+	/// <summary>
+	/// These uppercase names are separate native entry points from the lowercase ones. Calls must
+	/// use the exact exported names.
+	/// </summary>
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void ZGETRI(int* p0, _MKL_Complex16* p1, int* p2, int* p3, _MKL_Complex16* p4, int* p5, int* p6);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void ZGETRF(int* p0, int* p1, _MKL_Complex16* p2, int* p3, int* p4, int* p5);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void ZGETRS(sbyte* p0, int* p1, int* p2, _MKL_Complex16* p3, int* p4, int* p5, _MKL_Complex16* p6, int* p7, int* p8);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void DGETRF(int* p0, int* p1, double* p2, int* p3, int* p4, int* p5);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void DGETRS(sbyte* p0, int* p1, int* p2, double* p3, int* p4, int* p5, double* p6, int* p7, int* p8);
+
+	[SuppressUnmanagedCodeSecurity]
+	[DllImport("mkl_intel_thread.dll", CallingConvention=CallingConvention.Cdecl)]
+	public unsafe static extern void DGETRI(int* p0, double* p1, int* p2, int* p3, double* p4, int* p5, int* p6);
+	/// <summary>
+	/// Always returns 1, which reports a successful load for every reason code.
+	/// </summary>
+	public static unsafe int DllMain(HINSTANCE__* hModule, uint dwReason, void* lpvReserved)
+	{
+		return 1;
+	}
+}
+
+namespace Zenvatra.MatrixLibrary
+{
+	/// <summary>
+	/// Thrown when the dimensions of two matrices do not fit the requested operation.
+	/// </summary>
+	public class SizeMismatchException : MatrixException
+	{
+		public SizeMismatchException(string message) : base(message)
+		{
+		}
+	}
+	
+	/// <summary>
+	/// Thrown when an operation needs a square matrix and receives a rectangular one.
+	/// </summary>
+	public class NotSquareMatrixException : MatrixException
+	{
+		public NotSquareMatrixException(string message) : base(message)
+		{
+		}
+	}
+
+	/// <summary>
+	/// Holds the result of a Cholesky factorization: the order n, the status code inf, and the
+	/// factored entries in a.
+	/// </summary>
+	public class CCholesky
+	{
+		/// <summary>
+		/// Order of the square matrix; the factor is n by n.
+		/// </summary>
+		private int n;
+		/// <summary>
+		/// Status code from the factorization. Zero means it succeeded; any other value makes L
+		/// return null and Succeeded return false.
+		/// </summary>
+		private int inf;
+		/// <summary>
+		/// Native n*n buffer of complex entries that the factorization writes into. L reads it as
+		/// column-major with leading dimension n.
+		/// </summary>
+		private unsafe complex* a;
+
+		/// <summary>
+		/// Returns a fresh n by n matrix holding the lower-triangular factor, or null when the
+		/// factorization did not succeed. The returned matrix does not share storage with this
+		/// buffer.
+		/// </summary>
+		public unsafe CMatrix L
+		{
+			get
+			{
+				// Any nonzero status means the entries in a are not a usable factor, so no matrix
+				// is built.
+				if (inf == 0)
+				{
+					int t, i;
+					// Only the lower triangle and the diagonal of Z are written below. Entries
+					// above the diagonal keep whatever the CMatrix constructor puts there.
+					CMatrix Z = new CMatrix(n, n);
+					t = 0;
+					// Guards the do-while loops, which would otherwise run once even when n is 0.
+					// With n = 0 an empty 0 by 0 matrix is returned.
+					if (0 < n)
+					{
+						// The outer loop walks t over rows 0 to n-1.
+						do
+						{
+							i = 0;
+							// Always true because t starts at 0. It mirrors the n guard so the
+							// inner do-while runs at least once with i = 0.
+							if (0 <= t)
+							{
+								// The inner loop walks i over columns 0 to t, so only entries on
+								// or below the diagonal are copied.
+								do
+								{
+									// In column-major order with leading dimension n, index n*i +
+									// t is row t, column i. For example, with n = 3, t = 2 and i =
+									// 1 the index is 5, which is entry (2,1) of the lower
+									// triangle.
+									Z.a[n * i + t] = a[n * i + t];
+									i = i + 1;
+								}
+								while (i <= t);
+							}
+							t = t + 1;
+						}
+						while (t < n);
+					}
+					// The caller owns Z. Changing it does not touch the buffer a.
+					return Z;
+				}
+				return null;
+			}
+		}
+
+		/// <summary>
+		/// Order of the factored matrix, reported even when the factorization failed.
+		/// </summary>
+		public unsafe int Size
+		{
+			get
+			{
+				return n;
+			}
+		}
+
+		/// <summary>
+		/// True exactly when the status code is zero, which is the same condition under which L
+		/// returns a matrix.
+		/// </summary>
+		public unsafe bool Succeeded
+		{
+			// The bool is marshalled as a single byte for native callers.
+			[return: MarshalAs(UnmanagedType.U1)]
+			get
+			{
+				return inf == 0;
+			}
+		}
+	}
+}

@@ -1,0 +1,154 @@
+namespace Zenvatra.MatrixLibrary
+{
+    /// <summary>
+    /// Results of a general complex eigenproblem: n eigenvalues in w, with right and left
+    /// eigenvectors in vr and vl. The eigenvectors are stored column-major, one per column of n
+    /// entries.
+    /// </summary>
+    public class CEigen
+    {
+        int n;
+        private unsafe Zenvatra.MatrixLibrary.complex* a;
+        private unsafe Zenvatra.MatrixLibrary.complex* w;
+        private unsafe Zenvatra.MatrixLibrary.complex* vl;
+        private unsafe Zenvatra.MatrixLibrary.complex* vr;
+        private unsafe double* scale;
+        int inf;
+        /// <summary>
+        /// Indexes outside 0..n-1 throw rather than reading past the end of w.
+        /// </summary>
+        unsafe public complex get_Eigenvalue(int index)
+        {
+            if (index >= 0 && index < this.n)
+            {
+                Zenvatra.MatrixLibrary.complex result = this.w[index];
+                return result;
+            }
+            else
+            {
+                throw new IndexOutOfBoundsException("Index out of bounds.");
+            }
+        }
+        public unsafe CVector Eigenvalues
+        {
+            get
+            {
+                return new Zenvatra.MatrixLibrary.CVector(this.w, this.n, 1);
+            }
+        }
+        /// <summary>
+        /// The index selects a column of vr, which starts at offset index*n. For n=3, index 2
+        /// starts at element 6. Returns null when right eigenvectors were not kept.
+        /// </summary>
+        unsafe public CVector get_Eigenvector(int index)
+        {
+            if (index >= 0 && index < this.n)
+            {
+                if (this.vr == null)
+                {
+                    return null;
+                }
+                else
+                {
+                    CVector result = new Zenvatra.MatrixLibrary.CVector(this.vr + index * n, this.n, 1);
+                    return result;
+                }
+            }
+            else
+            {
+                throw new IndexOutOfBoundsException("Index out of bounds.");
+            }
+        }
+        public unsafe CMatrix Eigenvectors
+        {
+            get
+            {
+                if (this.vr == null)
+                {
+                    return null;
+                }
+                else
+                {
+                    Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.vr, this.n, this.n);
+                    return result;
+                }
+            }
+        }
+        /// <summary>
+        /// Uses the same column layout as get_Eigenvector, read from vl. Returns null when left
+        /// eigenvectors were not kept.
+        /// </summary>
+        [System.Runtime.CompilerServices.IndexerName("LeftEigenvector")]
+        unsafe public CVector this[int index]
+        {
+            get
+            {
+                if (index >= 0 && index < this.n)
+                {
+                    if (this.vl == null)
+                    {
+                        return null;
+                    }
+                    else
+                    {
+                        CVector result = new Zenvatra.MatrixLibrary.CVector(this.vl + index * n, this.n, 1);
+                        return result;
+                    }
+                }
+                else
+                {
+                    throw new IndexOutOfBoundsException("Index out of bounds.");
+                }
+            }
+        }
+        public unsafe CMatrix LeftEigenvectors
+        {
+            get
+            {
+                if (this.vl == null)
+                {
+                    return null;
+                }
+                else
+                {
+                    Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.vl, this.n, this.n);
+                    return result;
+                }
+            }
+        }
+        /// <summary>
+        /// Diagonal matrix of the eigenvalues. In column-major storage the diagonal step is n+1, so
+        /// for n=3 the values land at elements 0, 4 and 8.
+        /// </summary>
+        public unsafe CMatrix D
+        {
+            get
+            {
+                int i;
+                CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.n, this.n);
+                for (i = 0; i < this.n; i++)
+                {
+                    result.a[(this.n + 1) * i] = w[i];
+                }
+                return result;
+            }
+        }
+        /// <summary>
+        /// Any nonzero status counts as failure.
+        /// </summary>
+        public bool Succeded
+        {
+            get
+            {
+                return this.inf == 0;
+            }
+        }
+        public int Size
+        {
+            get
+            {
+                return this.n;
+            }
+        }
+    }
+}

@@ -1,0 +1,387 @@
+using System;
+using System.Runtime.Serialization;
+namespace Zenvatra.MatrixLibrary
+{
+    [Serializable]
+    public partial class CMatrix : ICloneable, ISerializable
+    {
+        /// <summary>
+        /// Storage is column-major, so row i, column j sits at a[mRows*j + i].
+        /// </summary>
+        internal int mCols;
+        internal int mRows;
+        [NonSerialized]
+        internal int mCells;
+        [NonSerialized]
+        internal unsafe Zenvatra.MatrixLibrary.complex* a;
+        /// <summary>
+        /// The real matrix is converted to complex first, and then the complex product is used.
+        /// </summary>
+        unsafe public static Zenvatra.MatrixLibrary.CMatrix operator *(Zenvatra.MatrixLibrary.CMatrix matrix1, Zenvatra.MatrixLibrary.Matrix matrix2)
+        {
+            return matrix1 * matrix2.ToCMatrix();
+        }
+        public static Zenvatra.MatrixLibrary.CMatrix operator *(Zenvatra.MatrixLibrary.complex scalar, Zenvatra.MatrixLibrary.CMatrix matrix)
+        {
+            Zenvatra.MatrixLibrary.complex num = scalar;
+            return matrix * num;
+        }
+        /// <summary>
+        /// Returns the same instance, unlike Plus, which builds a new matrix.
+        /// </summary>
+        public static Zenvatra.MatrixLibrary.CMatrix operator +(Zenvatra.MatrixLibrary.CMatrix matrix)
+        {
+            return matrix;
+        }
+        /// <summary>
+        /// Two nulls are equal, and exactly one null is unequal. Otherwise the shapes must match
+        /// and every element must be exactly equal, with no tolerance (see IsEqual for a tolerant
+        /// comparison).
+        /// </summary>
+        unsafe public static bool op_Equality(Zenvatra.MatrixLibrary.CMatrix matrix1, Zenvatra.MatrixLibrary.CMatrix matrix2)
+        {
+            if ((object)matrix1 == null && (object)matrix2 == null)
+            {
+                return true;
+            }
+            else if (((object)matrix1 == null && (object)matrix2 != null) || ((object)matrix1 != null && (object)matrix2 == null))
+            {
+                return false;
+            }
+            else
+            {
+                int i, j;
+                int rows = matrix1.Rows;
+                j = matrix1.Cols;
+                if (rows == matrix2.Rows && j == matrix2.Cols)
+                {
+                    int cells = j * rows;
+                    for (i = 0; i < cells; i++)
+                    {
+                        if (matrix1.a[i] != matrix2.a[i])
+                        {
+                            return false;
+                        }
+                    }
+                    return true;
+                }
+                return false;
+            }
+        }
+        unsafe public static implicit operator complex[,](Zenvatra.MatrixLibrary.CMatrix matrix)
+        {
+            return matrix.ToArray();
+        }
+        unsafe public static implicit operator Zenvatra.MatrixLibrary.CMatrix(complex[,] array)
+        {
+            return new Zenvatra.MatrixLibrary.CMatrix(array);
+        }
+        /// <summary>
+        /// Converts column-major storage into a [row, column] array.
+        /// </summary>
+        unsafe public complex[,] ToArray()
+        {
+            int i, j;
+            complex[,] result = new complex[this.mRows, this.mCols];
+            result.Initialize();
+            for (i = 0; i < this.mRows; i++)
+            {
+                for (j = 0; j < this.mCols; j++)
+                {
+                    complex num = this.a[this.mRows * j + i];
+                    result[i, j] = num;
+                }
+            }
+            return result;
+        }
+        /// <summary>
+        /// Reads every second double starting at 0, which gives the real parts if complex is two
+        /// doubles with the real part first. For 3 cells this reads doubles 0, 2 and 4.
+        /// </summary>
+        unsafe public Zenvatra.MatrixLibrary.Matrix Real()
+        {
+            Zenvatra.MatrixLibrary.Matrix result = new Zenvatra.MatrixLibrary.Matrix(this.mRows, this.mCols);
+            Module.cblas_dcopy(this.mCells, ((double*)a), 2, ((double*)result.a), 1);
+            return result;
+        }
+        /// <summary>
+        /// Uses the same stride of 2 but starts one double later, giving the imaginary parts:
+        /// doubles 1, 3 and 5 for 3 cells.
+        /// </summary>
+        unsafe public Zenvatra.MatrixLibrary.Matrix Imag()
+        {
+            Zenvatra.MatrixLibrary.Matrix result = new Zenvatra.MatrixLibrary.Matrix(this.mRows, this.mCols);
+            Module.cblas_dcopy(this.mCells, ((double*)a) + 1, 2, ((double*)result.a), 1);
+            return result;
+        }
+        public static Zenvatra.MatrixLibrary.CMatrix Add(Zenvatra.MatrixLibrary.CMatrix matrix1, Zenvatra.MatrixLibrary.CMatrix matrix2)
+        {
+            return matrix1 + matrix2;
+        }
+        public static Zenvatra.MatrixLibrary.CMatrix Subtract(Zenvatra.MatrixLibrary.CMatrix matrix1, Zenvatra.MatrixLibrary.CMatrix matrix2)
+        {
+            return matrix1 - matrix2;
+        }
+        public static Zenvatra.MatrixLibrary.CMatrix Multiply(Zenvatra.MatrixLibrary.CMatrix matrix1, Zenvatra.MatrixLibrary.CMatrix matrix2)
+        {
+            return matrix1 * matrix2;
+        }
+        public static Zenvatra.MatrixLibrary.CMatrix Multiply(Zenvatra.MatrixLibrary.CMatrix matrix1, Zenvatra.MatrixLibrary.Matrix matrix2)
+        {
+            return matrix1 * matrix2;
+        }
+        public static Zenvatra.MatrixLibrary.CMatrix Multiply(Zenvatra.MatrixLibrary.CMatrix matrix, Zenvatra.MatrixLibrary.CVector vector)
+        {
+            return matrix * vector;
+        }
+        public static Zenvatra.MatrixLibrary.CMatrix Multiply(Zenvatra.MatrixLibrary.CMatrix matrix, Zenvatra.MatrixLibrary.complex scalar)
+        {
+            Zenvatra.MatrixLibrary.complex num = scalar;
+            return matrix * num;
+        }
+        public static Zenvatra.MatrixLibrary.CMatrix Negate(Zenvatra.MatrixLibrary.CMatrix matrix)
+        {
+            return -matrix;
+        }
+        public static Zenvatra.MatrixLibrary.CMatrix Plus(Zenvatra.MatrixLibrary.CMatrix matrix)
+        {
+            return new Zenvatra.MatrixLibrary.CMatrix(matrix);
+        }
+        /// <summary>
+        /// The tolerance is the largest absolute element times double epsilon (2.22e-16). A largest
+        /// value of 1000 gives a tolerance of about 2.2e-13.
+        /// </summary>
+        public bool IsEqual(Zenvatra.MatrixLibrary.CMatrix matrix)
+        {
+            double diff = this.Norm(NormType.MaxAbsValue) * 2.220446049250313E-16;
+            return this.IsEqual(matrix, diff);
+        }
+        /// <summary>
+        /// The getter returns a copy in column-major order. The setter writes mCells values, so the
+        /// array must be at least that long or indexing throws.
+        /// </summary>
+        public unsafe complex[] Data
+        {
+            get
+            {
+                int i;
+                complex[] result = new complex[this.mCells];
+                result.Initialize();
+                for (i = 0; i < this.mCells; i++)
+                {
+                    result[i] = this.a[i];
+                }
+                return result;
+            }
+            set
+            {
+                int i;
+                for (i = 0; i < this.mCells; i++)
+                {
+                    this.a[i] = value[i];
+                }
+            }
+        }
+        /// <summary>
+        /// Setting Rows or Cols resizes the matrix rather than only relabelling it.
+        /// </summary>
+        public int Rows
+        {
+            get
+            {
+                return this.mRows;
+            }
+            set
+            {
+                this.Resize(value, this.mCols);
+            }
+        }
+        public int Cols
+        {
+            get
+            {
+                return this.mCols;
+            }
+            set
+            {
+                this.Resize(this.mRows, value);
+            }
+        }
+        public bool IsSquare
+        {
+            get
+            {
+                return this.mRows == this.mCols;
+            }
+        }
+        /// <summary>
+        /// The default range is 0 to 10.
+        /// </summary>
+        public void FillRandom()
+        {
+            this.FillRandom((double)((double)0), (double)((double)10));
+        }
+        public void FillRandom(double lowerBound, double upperBound)
+        {
+            this.FillRandom(lowerBound, upperBound, 0);
+        }
+        unsafe public virtual object Clone()
+        {
+            return new Zenvatra.MatrixLibrary.CMatrix(this.a, this.mRows, this.mCols);
+        }
+        /// <summary>
+        /// Sums min(rows, cols) diagonal entries, stepping mRows+1 each time. A 3×2 matrix uses
+        /// elements 0 and 4.
+        /// </summary>
+        unsafe public complex Trace()
+        {
+            int i;
+            complex sum;
+            int l = (int)((this.mRows < this.mCols) ? this.mRows : this.mCols);
+            sum = default(complex);
+            sum = new complex(((double)0));
+            for (i = 0; i < l; i++)
+            {
+                complex num2 = this.a[(this.mRows + 1) * i];
+                sum += num2;
+            }
+            return sum;
+        }
+        /// <summary>
+        /// Each source column i is contiguous. Copying it with stride mCols, starting at result.a +
+        /// i, lays it out as row i of the cols×rows result. For a 2×3 source, column 1 (elements 2
+        /// and 3) goes to result elements 1 and 4.
+        /// </summary>
+        unsafe public Zenvatra.MatrixLibrary.CMatrix Transpose()
+        {
+            int i;
+            Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.mCols, this.mRows);
+            for (i = 0; i < this.mCols; i++)
+            {
+                Module.cblas_zcopy(this.mRows, a + this.mRows * i, 1, result.a + i, this.mCols);
+            }
+            return result;
+        }
+        public Zenvatra.MatrixLibrary.CMatrix Times(Zenvatra.MatrixLibrary.CMatrix matrix)
+        {
+            return this * matrix;
+        }
+        public Zenvatra.MatrixLibrary.CMatrix Times(Zenvatra.MatrixLibrary.CVector vector)
+        {
+            return this * vector;
+        }
+        public Zenvatra.MatrixLibrary.CMatrix Times(complex scalar)
+        {
+            complex num = scalar;
+            return this * num;
+        }
+        /// <summary>
+        /// Inverse and Determinant go through an LU factorisation, while PseudoInverse and Rank go
+        /// through an SVD.
+        /// </summary>
+        public Zenvatra.MatrixLibrary.CMatrix Inverse()
+        {
+            return new Zenvatra.MatrixLibrary.CLU(this).Inverse();
+        }
+        public Zenvatra.MatrixLibrary.CMatrix PseudoInverse()
+        {
+            return new Zenvatra.MatrixLibrary.CSVD(this).PseudoInverse();
+        }
+        public Zenvatra.MatrixLibrary.CMatrix PseudoInverse(double tolerance)
+        {
+            return new Zenvatra.MatrixLibrary.CSVD(this).PseudoInverse(tolerance);
+        }
+        /// <summary>
+        /// The diagonal has min(rows, cols) elements, taken with stride mRows+1.
+        /// </summary>
+        unsafe public Zenvatra.MatrixLibrary.CVector Diagonal()
+        {
+            int min = (int)((this.mRows < this.mCols) ? this.mRows : this.mCols);
+            return new Zenvatra.MatrixLibrary.CVector(this.a, min, this.mRows + 1);
+        }
+        public int Rank()
+        {
+            return new Zenvatra.MatrixLibrary.CSVD(this, true).Rank();
+        }
+        public complex Determinant()
+        {
+            return new Zenvatra.MatrixLibrary.CLU(this).Determinant();
+        }
+        /// <summary>
+        /// Works on a new matrix built from this one, passing every element through function in
+        /// storage order.
+        /// </summary>
+        unsafe public CMatrix ApplyFunction(ComplexFunction1Cmp function)
+        {
+            int i;
+            complex* data;
+            Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this);
+            data = result.a;
+            for (i = 0; i < this.mCells; i++)
+            {
+                data[i] = function(data[i]);
+            }
+            return result;
+        }
+        unsafe public Zenvatra.MatrixLibrary.CMatrix ApplyFunction(ComplexFunction2Cmp function, Zenvatra.MatrixLibrary.complex value2)
+        {
+            int i;
+            complex* data;
+            Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this);
+            data = result.a;
+            for (i = 0; i < this.mCells; i++)
+            {
+                data[i] = function(data[i], value2);
+            }
+			return result;
+        }
+        unsafe public Zenvatra.MatrixLibrary.CMatrix ApplyFunction(ComplexFunction1Cmp1Int function, int value)
+        {
+            int i;
+            complex* data;
+            Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this);
+            data = result.a;
+            for (i = 0; i < this.mCells; i++)
+            {
+                data[i] = function(data[i], value);
+            }
+            return result;
+        }
+        /// <summary>
+        /// Cell i lies at column i / mRows and row i % mRows, and the column is passed first. With
+        /// 3 rows, cell 7 gives column 2, row 1.
+        /// </summary>
+        unsafe public Zenvatra.MatrixLibrary.CMatrix ApplyFunction(ComplexFunction1Cmp2Int function)
+        {
+            int i;
+            complex* data;
+            Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this);
+            data = result.a;
+            for (i = 0; i < this.mCells; i++)
+            {
+                int j = (int)(i / this.mRows);
+                int k = (int)(i % this.mRows);
+                data[i] = function(data[i], j, k);
+            }
+            return result;
+        }
+        /// <summary>
+        /// Uses the same column-then-row indexes as the overload above, with value2 passed before
+        /// them.
+        /// </summary>
+        unsafe public Zenvatra.MatrixLibrary.CMatrix ApplyFunction(ComplexFunction2Cmp2Int function, Zenvatra.MatrixLibrary.complex value2)
+        {
+            int i;
+            complex* data;
+            Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this);
+            data = result.a;
+            for (i = 0; i < this.mCells; i++)
+            {
+                int j = (int)(i / this.mRows);
+                int k = (int)(i % this.mRows);
+                data[i] = function(data[i], value2, j, k);
+            }
+            return result;
+        }
+    }
+}

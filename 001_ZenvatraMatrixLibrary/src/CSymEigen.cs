@@ -1,0 +1,107 @@
+namespace Zenvatra.MatrixLibrary
+{
+    /// <summary>
+    /// Results of a Hermitian eigenproblem: real eigenvalues in w, with eigenvectors held
+    /// column-major in a, n per column.
+    /// </summary>
+    public class CSymEigen
+    {
+        int n;
+        private unsafe Zenvatra.MatrixLibrary.complex* a;
+        private unsafe double* w;
+        int inf;
+        unsafe public double get_Eigenvalue(int index)
+        {
+            if (index >= 0 && index < this.n)
+            {
+                return this.w[index];
+            }
+            else
+            {
+                throw new IndexOutOfBoundsException("Index out of bounds.");
+            }
+        }
+        public unsafe Vector Eigenvalues
+        {
+            get
+            {
+                return new Zenvatra.MatrixLibrary.Vector(this.w, this.n, 1);
+            }
+        }
+        public unsafe CMatrix Eigenvectors
+        {
+            get
+            {
+                if (this.a == null)
+                {
+                    return null;
+                }
+                else
+                {
+                    Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.a, this.n, this.n);
+                    return result;
+                }
+            }
+        }
+        /// <summary>
+        /// The index selects a column of a, which starts at element n*index. For n=4, index 1
+        /// starts at element 4. Returns null when eigenvectors were not kept.
+        /// </summary>
+        [System.Runtime.CompilerServices.IndexerName("Eigenvector")]
+        public unsafe CVector this[int index]
+        {
+            get
+            {
+                if (index >= 0 && index < this.n)
+                {
+                    if (this.a == null)
+                    {
+                        return null;
+                    }
+                    else
+                    {
+                        CVector result = new Zenvatra.MatrixLibrary.CVector(this.a + this.n * index, this.n, 1);
+                        return result;
+                    }
+                }
+                else
+                {
+                    throw new IndexOutOfBoundsException("Index out of bounds.");
+                }
+            }
+        }
+        /// <summary>
+        /// Any nonzero status counts as failure.
+        /// </summary>
+        public bool Succeded
+        {
+            get
+            {
+                return this.inf == 0;
+            }
+        }
+        /// <summary>
+        /// Real diagonal matrix of the eigenvalues, placed with stride n+1.
+        /// </summary>
+        public unsafe Matrix D
+        {
+            get
+            {
+                int i;
+                Matrix result = new Zenvatra.MatrixLibrary.Matrix(this.n, this.n);
+                for (i = 0; i < this.n; i++)
+                {
+                    result.a[(this.n + 1) * i] = w[i];
+                }
+                return result;
+            }
+        }
+        public int Size
+        {
+            get
+            {
+                return this.n;
+            }
+        }
+    }
+}

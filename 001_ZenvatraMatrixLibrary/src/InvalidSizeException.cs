@@ -1,0 +1,12 @@
+using Zenvatra.MatrixLibrary;
+using System.Security.Permissions;
+namespace Zenvatra.MatrixLibrary
+{
+    public class InvalidSizeException : Zenvatra.MatrixLibrary.MatrixException
+    {
+        public InvalidSizeException(string message)
+            : base(message)
+        {
+        }
+    }
+}

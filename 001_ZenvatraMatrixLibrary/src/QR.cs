@@ -1,0 +1,105 @@
+using System;
+using Zenvatra.MatrixLibrary;
+
+namespace Zenvatra.MatrixLibrary
+{
+	/// <summary>
+	/// The QR decomposition.
+	/// </summary>
+	unsafe public class QR
+	{
+		private int  mRows, mCols, mCells;
+
+		/// <summary>
+		/// tau and jpvt are native buffers; jpvt holds LAPACK-style one-based column indices.
+		/// </summary>
+		private double  *a, tau;
+		private int  *jpvt;
+
+		/// <value> The rows.</value>
+		public int Rows
+		{
+			get
+			{
+				return mRows;
+			}
+		}
+
+		/// <value> The columns.</value>
+		public int Cols
+		{
+			get
+			{
+				return mCols;
+			}
+		}
+
+		/// <value> The R matrix.</value>
+		public Matrix R
+		{
+			get
+			{
+				int  row, col;
+				int  k;
+				int  count;
+
+				// R is k x mCols with k = min(rows, cols), upper trapezoidal.
+				k = Math.Min(mRows, mCols);
+				Matrix  matrix1 = new Matrix(k, mCols);
+
+				for (col = 0; col < mCols; ++col)
+				{
+					// Copies only entries on or above the diagonal, where the factor R is stored.
+					// Entries below the diagonal are left at zero.
+					count = Math.Min(col + 1, k);
+					for (row = 0; row < count; ++row)
+					{
+						matrix1.a[k*col + row] = a[mRows*col + row];
+					}
+				}
+
+				return matrix1;
+			}
+		}
+
+		/// <value> The permutation matrix.</value>
+		public Matrix P
+		{
+			get
+			{
+				int  k;
+
+				Matrix  matrix1 = new Matrix(mCols, mCols);
+				for (k = 0; k < mCols; ++k)
+				{
+					// Subtracting 1 converts the one-based pivot into a zero-based row index.
+					// Column k of P has its single 1 at the original column that was moved to
+					// position k.
+					matrix1[jpvt[k] - 1, k] = 1.0;
+				}
+				return matrix1;
+			}
+		}
+
+		/// <value> A copy of the permutation array.</value>
+		public int[] Pivots
+		{
+			get
+			{
+				int  index;
+
+				int[]  resultArray = new int[mCols];
+				int*  intr = jpvt;
+
+				resultArray.Initialize();
+				for (index = 0; index < mCols; ++index)
+				{
+					// Returned pivots are zero-based, unlike the stored array.
+					resultArray[index] = intr[index] - 1;
+				}
+
+				return resultArray;
+			}
+		}
+	}
+}

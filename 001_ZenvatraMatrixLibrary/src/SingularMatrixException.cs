@@ -1,0 +1,15 @@
+using Zenvatra.MatrixLibrary;
+using System.Security.Permissions;
+namespace Zenvatra.MatrixLibrary
+{
+    /// <summary>
+    /// Derives from MatrixException, so catching that base type also catches this.
+    /// </summary>
+    public class SingularMatrixException : Zenvatra.MatrixLibrary.MatrixException
+    {
+        public SingularMatrixException(string message)
+            : base(message)
+        {
+        }
+    }
+}
