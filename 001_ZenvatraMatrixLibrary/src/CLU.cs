@@ -128,5 +128,57 @@ namespace Zenvatra.MatrixLibrary
                 return this.inf != 0;
             }
         }
+        /// <summary>
+        /// Factors a copy of the matrix with LAPACK routine ZGETRF; the matrix is left unchanged.
+        /// </summary>
+        public unsafe CLU(CMatrix matrix)
+        {
+            int m, n, info;
+            this.mRows = m = matrix.mRows;
+            this.mCols = n = matrix.mCols;
+            this.mCells = matrix.mCells;
+            this.np = System.Math.Min(m, n);
+            this.a = (complex*)System.Runtime.InteropServices.Marshal.AllocHGlobal(this.mCells * sizeof(complex));
+            this.ipiv = (int*)System.Runtime.InteropServices.Marshal.AllocHGlobal(this.np * sizeof(int));
+            Module.cblas_zcopy(this.mCells, matrix.a, 1, this.a, 1);
+            Module.ZGETRF(&m, &n, (_MKL_Complex16*)this.a, &m, this.ipiv, &info);
+            this.inf = info;
+        }
+        /// <summary>
+        /// The inverse of the factored matrix, with LAPACK routine ZGETRI.
+        /// </summary>
+        /// <exception cref="NotSquareMatrixException">If the matrix is not square.</exception>
+        /// <exception cref="SingularMatrixException">If the matrix is singular.</exception>
+        public unsafe CMatrix Inverse()
+        {
+            if (this.mRows != this.mCols) throw new NotSquareMatrixException("The matrix is not square.");
+            if (this.inf != 0) throw new SingularMatrixException();
+            CMatrix result = new CMatrix(this.a, this.mRows, this.mCols);
+            int n = this.mRows, lwork = -1, info;
+            complex size;
+            // The first call only asks for the best workspace size.
+            Module.ZGETRI(&n, (_MKL_Complex16*)result.a, &n, this.ipiv, (_MKL_Complex16*)&size, &lwork, &info);
+            lwork = (int)size.Real;
+            fixed (complex* work = new complex[lwork])
+            {
+                Module.ZGETRI(&n, (_MKL_Complex16*)result.a, &n, this.ipiv, (_MKL_Complex16*)work, &lwork, &info);
+            }
+            return result;
+        }
+        /// <summary>
+        /// The product of U's diagonal, its sign changed once for every row swap.
+        /// </summary>
+        /// <exception cref="NotSquareMatrixException">If the matrix is not square.</exception>
+        public unsafe complex Determinant()
+        {
+            if (this.mRows != this.mCols) throw new NotSquareMatrixException("The matrix is not square.");
+            complex det = complex.One;
+            for (int i = 0; i < this.np; i++)
+            {
+                det = det * this.a[(this.mRows + 1) * i];
+                if (this.ipiv[i] != i + 1) det = -det;
+            }
+            return det;
+        }
     }
 }

@@ -383,5 +383,175 @@ namespace Zenvatra.MatrixLibrary
             }
             return result;
         }
+        /// <summary>
+        /// Constructs a zero-filled matrix of rows by cols.
+        /// </summary>
+        /// <exception cref="InvalidSizeException">If rows or cols is less than 1.</exception>
+        unsafe public CMatrix(int rows, int cols)
+        {
+            if (rows < 1 || cols < 1) throw new InvalidSizeException();
+            this.mRows = rows;
+            this.mCols = cols;
+            this.mCells = rows * cols;
+            this.a = (complex*)System.Runtime.InteropServices.Marshal.AllocHGlobal(this.mCells * sizeof(complex));
+            if (this.a == null) throw new OutOfMemoryException();
+            for (int i = 0; i < this.mCells; i++) this.a[i] = complex.Zero;
+        }
+        unsafe public CMatrix(CMatrix matrix) : this(matrix.a, matrix.mRows, matrix.mCols)
+        {
+        }
+        /// <summary>
+        /// Builds the matrix from array[row, col].
+        /// </summary>
+        unsafe public CMatrix(complex[,] array) : this(array.GetLength(0), array.GetLength(1))
+        {
+            for (int i = 0; i < this.mRows; i++)
+                for (int j = 0; j < this.mCols; j++)
+                    this.a[this.mRows * j + i] = array[i, j];
+        }
+        /// <summary>
+        /// Copies rows * cols column-major elements from data; nothing is shared with it.
+        /// </summary>
+        unsafe internal CMatrix(complex* data, int rows, int cols) : this(rows, cols)
+        {
+            Module.cblas_zcopy(this.mCells, data, 1, this.a, 1);
+        }
+        protected CMatrix(SerializationInfo info, StreamingContext context) : this(info.GetInt32("rows"), info.GetInt32("cols"))
+        {
+            this.Data = (complex[])info.GetValue("data", typeof(complex[]));
+        }
+        public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
+        {
+            info.AddValue("rows", this.mRows);
+            info.AddValue("cols", this.mCols);
+            info.AddValue("data", this.Data);
+        }
+        /// <exception cref="IndexOutOfBoundsException">If the indices are outside the matrix.</exception>
+        unsafe public complex this[int row, int col]
+        {
+            get
+            {
+                if (row < 0 || row >= this.mRows || col < 0 || col >= this.mCols) throw new IndexOutOfBoundsException();
+                return this.a[this.mRows * col + row];
+            }
+            set
+            {
+                if (row < 0 || row >= this.mRows || col < 0 || col >= this.mCols) throw new IndexOutOfBoundsException();
+                this.a[this.mRows * col + row] = value;
+            }
+        }
+        /// <summary>
+        /// Keeps the elements both sizes share and sets the new ones to zero.
+        /// </summary>
+        unsafe public void Resize(int rows, int cols)
+        {
+            CMatrix resized = new CMatrix(rows, cols);
+            int minRows = Math.Min(rows, this.mRows);
+            for (int j = 0; j < Math.Min(cols, this.mCols); j++)
+                Module.cblas_zcopy(minRows, this.a + this.mRows * j, 1, resized.a + rows * j, 1);
+            System.Runtime.InteropServices.Marshal.FreeHGlobal((IntPtr)this.a);
+            this.a = resized.a;
+            this.mRows = rows;
+            this.mCols = cols;
+            this.mCells = rows * cols;
+        }
+        /// <summary>
+        /// Applies op to each pair of elements of two matrices of the same size.
+        /// </summary>
+        unsafe private static CMatrix ElementWise(CMatrix matrix1, CMatrix matrix2, ComplexFunction2Cmp op)
+        {
+            if (matrix1.mRows != matrix2.mRows || matrix1.mCols != matrix2.mCols) throw new SizeMismatchException();
+            CMatrix result = new CMatrix(matrix1.mRows, matrix1.mCols);
+            for (int i = 0; i < result.mCells; i++)
+                result.a[i] = op(matrix1.a[i], matrix2.a[i]);
+            return result;
+        }
+        public static CMatrix operator +(CMatrix matrix1, CMatrix matrix2)
+        {
+            return ElementWise(matrix1, matrix2, (x, y) => x + y);
+        }
+        public static CMatrix operator -(CMatrix matrix1, CMatrix matrix2)
+        {
+            return ElementWise(matrix1, matrix2, (x, y) => x - y);
+        }
+        public static CMatrix operator -(CMatrix matrix)
+        {
+            return matrix.ApplyFunction(x => -x);
+        }
+        /// <summary>
+        /// Uses BLAS routine "zgemm".
+        /// </summary>
+        /// <exception cref="SizeMismatchException">If the columns of matrix1 differ from the rows of matrix2.</exception>
+        unsafe public static CMatrix operator *(CMatrix matrix1, CMatrix matrix2)
+        {
+            if (matrix1.mCols != matrix2.mRows) throw new SizeMismatchException();
+            int m = matrix1.mRows, n = matrix2.mCols, k = matrix1.mCols;
+            sbyte trans = (sbyte)'N';
+            complex alpha = complex.One, beta = complex.Zero;
+            CMatrix result = new CMatrix(m, n);
+            Module.zgemm(&trans, &trans, &m, &n, &k, (_MKL_Complex16*)&alpha, (_MKL_Complex16*)matrix1.a, &m, (_MKL_Complex16*)matrix2.a, &k, (_MKL_Complex16*)&beta, (_MKL_Complex16*)result.a, &m);
+            return result;
+        }
+        /// <summary>
+        /// The result is a matrix of one column.
+        /// </summary>
+        public static CMatrix operator *(CMatrix matrix, CVector vector)
+        {
+            return matrix * vector.ToCMatrix();
+        }
+        public static CMatrix operator *(CMatrix matrix, complex scalar)
+        {
+            return matrix.ApplyFunction(x => x * scalar);
+        }
+        /// <summary>
+        /// Uses LAPACK routine "zlange".
+        /// </summary>
+        unsafe public double Norm(NormType type)
+        {
+            sbyte norm = (sbyte)"M1IF"[(int)type];
+            int m = this.mRows, n = this.mCols;
+            double[] work = new double[this.mRows];
+            fixed (double* w = work)
+            {
+                return Module.zlange(&norm, &m, &n, (_MKL_Complex16*)this.a, &m, w);
+            }
+        }
+        /// <summary>
+        /// Compares real and imaginary parts separately; the sign of the tolerance is ignored.
+        /// </summary>
+        unsafe public bool IsEqual(CMatrix matrix, double tolerance)
+        {
+            double tol = Math.Abs(tolerance);
+            for (int i = 0; i < this.mCells; i++)
+            {
+                if (Math.Abs(matrix.a[i].Real - this.a[i].Real) > tol || Math.Abs(matrix.a[i].Imag - this.a[i].Imag) > tol)
+                {
+                    return false;
+                }
+            }
+            return true;
+        }
+        /// <summary>
+        /// Draws the real and the imaginary part of each element as Matrix.FillRandom does.
+        /// </summary>
+        unsafe public void FillRandom(double lowerBound, double upperBound, int decimals)
+        {
+            double range = upperBound - lowerBound;
+            Random random = RandomServer.GetRandom();
+            for (int i = 0; i < this.mCells; i++)
+            {
+                this.a[i].Real = Math.Round((random.NextDouble() * range) + lowerBound, decimals);
+                this.a[i].Imag = Math.Round((random.NextDouble() * range) + lowerBound, decimals);
+            }
+        }
+        /// <summary>
+        /// The conjugate transpose.
+        /// </summary>
+        unsafe public CMatrix Adjoint()
+        {
+            CMatrix result = this.Transpose();
+            for (int i = 0; i < result.mCells; i++) result.a[i].Imag = -result.a[i].Imag;
+            return result;
+        }
     }
 }

@@ -179,5 +179,64 @@ namespace Zenvatra.MatrixLibrary
             int result = (int)((int)(i + 1));
             return result;
         }
+        /// <summary>
+        /// Decomposes a copy of the matrix with LAPACK routine "zgesdd": U, S and VH.
+        /// </summary>
+        public CSVD(CMatrix matrix) : this(matrix, false)
+        {
+        }
+        /// <summary>
+        /// With valuesOnly true only the singular values are computed (what CMatrix.Rank needs),
+        /// and U, V and VH are null.
+        /// </summary>
+        public unsafe CSVD(CMatrix matrix, bool valuesOnly)
+        {
+            this.mRows = matrix.mRows;
+            this.mCols = matrix.mCols;
+            this.mCells = matrix.mCells;
+            int m = this.mRows, n = this.mCols, k = Math.Min(m, n), info, lwork = -1;
+            sbyte jobz = (sbyte)(valuesOnly ? 'N' : 'A');
+            complex size;
+            this.s = (double*)System.Runtime.InteropServices.Marshal.AllocHGlobal(k * sizeof(double));
+            if (!valuesOnly)
+            {
+                this.u = (complex*)System.Runtime.InteropServices.Marshal.AllocHGlobal(m * m * sizeof(complex));
+                this.vt = (complex*)System.Runtime.InteropServices.Marshal.AllocHGlobal(n * n * sizeof(complex));
+            }
+            CMatrix copy = new CMatrix(matrix);
+            double[] rwork = new double[valuesOnly ? 7 * k : k * Math.Max(5 * k + 7, 2 * Math.Max(m, n) + 2 * k + 1)];
+            int[] iwork = new int[8 * k];
+            fixed (double* rw = rwork)
+            fixed (int* iw = iwork)
+            {
+                // The first call only asks for the best workspace size.
+                Module.zgesdd(&jobz, &m, &n, (_MKL_Complex16*)copy.a, &m, this.s, (_MKL_Complex16*)this.u, &m, (_MKL_Complex16*)this.vt, &n, (_MKL_Complex16*)&size, &lwork, rw, iw, &info);
+                lwork = (int)size.Real;
+                fixed (complex* work = new complex[lwork])
+                {
+                    Module.zgesdd(&jobz, &m, &n, (_MKL_Complex16*)copy.a, &m, this.s, (_MKL_Complex16*)this.u, &m, (_MKL_Complex16*)this.vt, &n, (_MKL_Complex16*)work, &lwork, rw, iw, &info);
+                }
+            }
+            System.Runtime.InteropServices.Marshal.FreeHGlobal((IntPtr)copy.a);
+            this.inf = info;
+        }
+        /// <summary>
+        /// The pseudoinverse V * S⁺ * Uᴴ, inverting only the singular values above |tolerance|.
+        /// </summary>
+        unsafe public CMatrix PseudoInverse(double tolerance)
+        {
+            int i;
+            double tol = Math.Abs(tolerance);
+            CMatrix u1 = this.U;
+            CMatrix sp = new CMatrix(this.mCols, u1.Cols);
+            for (i = 0; i < Math.Min(this.mRows, this.mCols); i++)
+            {
+                if (this.s[i] > tol)
+                {
+                    sp[i, i] = new complex(1.0 / this.s[i]);
+                }
+            }
+            return this.V * sp * u1.Adjoint();
+        }
     }
 }

@@ -1,8 +1,8 @@
 using System;
 using System.Runtime.Serialization;
 using System.Runtime.Serialization.Formatters.Binary;
+using System.Runtime.InteropServices;
 
-using Microsoft.VisualC;
 
 namespace Zenvatra.MatrixLibrary
 {
@@ -317,6 +317,177 @@ namespace Zenvatra.MatrixLibrary
 		public void FillRandom(double lowerBound, double upperBound)
 		{
 			FillRandom(lowerBound, upperBound, 0);
+		}
+
+		//-----------------------------------------------------------
+		// Constructors
+		//-----------------------------------------------------------
+		unsafe public CVector(complex[] array)
+		{
+			mCells = array.Length;
+			a = (complex *)Marshal.AllocHGlobal(mCells * sizeof(complex));
+			if (a == null) throw new OutOfMemoryException();
+			Data = array;
+		}
+
+		/// <summary>
+		/// A vector of size elements, all zero.
+		/// </summary>
+		unsafe public CVector(int size) : this(new complex[CheckedSize(size)])
+		{
+		}
+
+		unsafe public CVector(CVector vector) : this(vector.a, vector.mCells, 1)
+		{
+		}
+
+		/// <summary>
+		/// Copies size elements taken every step elements apart from newa into a new contiguous
+		/// buffer.
+		/// </summary>
+		unsafe internal CVector(complex * newa, int size, int step)
+		{
+			mCells = size;
+			a = (complex *)Marshal.AllocHGlobal(mCells * sizeof(complex));
+			Module.cblas_zcopy(mCells, newa, step, a, 1);
+		}
+
+		protected CVector(SerializationInfo info, StreamingContext context)
+			: this((complex[])info.GetValue("data", typeof(complex[])))
+		{
+		}
+
+		public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
+		{
+			info.AddValue("data", Data);
+		}
+
+		private static int CheckedSize(int size)
+		{
+			if (size < 1) throw new InvalidSizeException();
+			return size;
+		}
+
+		//-----------------------------------------------------------
+		/// <summary>
+		/// Keeps the leading elements and sets new ones to zero.
+		/// </summary>
+		unsafe public void Resize(int size)
+		{
+			complex * na = new CVector(size).a;
+			Module.cblas_zcopy(Math.Min(size, mCells), a, 1, na, 1);
+			Marshal.FreeHGlobal((IntPtr)a);
+			a = na;
+			mCells = size;
+		}
+
+		//-----------------------------------------------------------
+		unsafe private static CVector ElementWise(CVector vector1, CVector vector2, ComplexFunction2Cmp op)
+		{
+			if (vector1.mCells != vector2.mCells)
+				throw new SizeMismatchException();
+
+			CVector newVector = new CVector(vector1);
+			for (int i = 0; i < vector1.mCells; i++)
+				newVector.a[i] = op(vector1.a[i], vector2.a[i]);
+			return newVector;
+		}
+
+		//-----------------------------------------------------------
+		/// <summary>
+		/// x / y with LAPACK's robust complex division "dladiv".
+		/// </summary>
+		unsafe private static complex Quotient(complex x, complex y)
+		{
+			complex q;
+			Module.dladiv(&x.Real, &x.Imag, &y.Real, &y.Imag, &q.Real, &q.Imag);
+			return q;
+		}
+
+		public static CVector operator +(CVector vector, complex scalar)
+		{
+			return vector.ApplyFunction(x => x + scalar);
+		}
+
+		public static CVector operator -(complex scalar, CVector vector)
+		{
+			return vector.ApplyFunction(x => scalar - x);
+		}
+
+		public static CVector operator -(CVector vector, complex scalar)
+		{
+			return vector.ApplyFunction(x => x - scalar);
+		}
+
+		public static CVector operator *(CVector vector, complex scalar)
+		{
+			return vector.ApplyFunction(x => x * scalar);
+		}
+
+		public static CVector operator /(complex scalar, CVector vector)
+		{
+			return vector.ApplyFunction(x => Quotient(scalar, x));
+		}
+
+		public static CVector operator /(CVector vector, complex scalar)
+		{
+			return vector.ApplyFunction(x => Quotient(x, scalar));
+		}
+
+		public static CVector operator +(CVector vector1, CVector vector2)
+		{
+			return ElementWise(vector1, vector2, (x, y) => x + y);
+		}
+
+		public static CVector operator -(CVector vector1, CVector vector2)
+		{
+			return ElementWise(vector1, vector2, (x, y) => x - y);
+		}
+
+		public static CVector operator *(CVector vector1, CVector vector2)
+		{
+			return ElementWise(vector1, vector2, (x, y) => x * y);
+		}
+
+		public static CVector operator /(CVector vector1, CVector vector2)
+		{
+			return ElementWise(vector1, vector2, Quotient);
+		}
+
+		public static bool operator !=(CVector vector1, CVector vector2)
+		{
+			return !(vector1 == vector2);
+		}
+
+		//-----------------------------------------------------------
+		/// <summary>
+		/// Sum of the products of matching elements, without conjugation.
+		/// </summary>
+		unsafe public static complex DotProduct(CVector vector1, CVector vector2)
+		{
+			if (vector1.mCells != vector2.mCells)
+				throw new SizeMismatchException();
+
+			complex sum = complex.Zero;
+			for (int i = 0; i < vector1.mCells; i++)
+				sum = sum + vector1.a[i] * vector2.a[i];
+			return sum;
+		}
+
+		//-----------------------------------------------------------
+		/// <summary>Procedure filling a vector with values of a uniform generator within an
+		/// interval of given bounds, real and imaginary parts drawn separately and rounded to
+		/// the given number of decimals.</summary>
+		unsafe public void FillRandom(double lowerBound, double upperBound, int decimals)
+		{
+			double range = upperBound - lowerBound;
+			Random r = RandomServer.GetRandom();
+
+			for (int i = 0; i < mCells; i++)
+			{
+				a[i].Real = Math.Round(r.NextDouble() * range + lowerBound, decimals);
+				a[i].Imag = Math.Round(r.NextDouble() * range + lowerBound, decimals);
+			}
 		}
 	}
 }

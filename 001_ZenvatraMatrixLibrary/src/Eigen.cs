@@ -1,6 +1,5 @@
 using System.Runtime.Serialization.Formatters.Binary;
 
-using Microsoft.VisualC;
 
 namespace Zenvatra.MatrixLibrary
 {

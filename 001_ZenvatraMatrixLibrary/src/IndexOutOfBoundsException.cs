@@ -7,6 +7,11 @@ namespace Zenvatra.MatrixLibrary
     /// </summary>
     public class IndexOutOfBoundsException : Zenvatra.MatrixLibrary.MatrixException
     {
+        public IndexOutOfBoundsException()
+            : base("Index out of bounds.")
+        {
+        }
+
         public IndexOutOfBoundsException(string message)
             : base(message)
         {

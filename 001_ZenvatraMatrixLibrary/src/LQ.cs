@@ -1,4 +1,3 @@
-using Microsoft.VisualC;
 
 namespace Zenvatra.MatrixLibrary
 {

@@ -1,4 +1,3 @@
-using Microsoft.VisualC;
 
 namespace Zenvatra.MatrixLibrary
 {
@@ -176,5 +175,66 @@ namespace Zenvatra.MatrixLibrary
 			}
 		}
 
+
+		/// <summary>
+		/// Factors a copy of the matrix with LAPACK routine DGETRF; the matrix is left unchanged.
+		/// </summary>
+		unsafe public LU(Matrix matrix)
+		{
+			int m, n, info;
+
+			mRows = m = matrix.mRows;
+			mCols = n = matrix.mCols;
+			mCells = matrix.mCells;
+			np = ( mRows <= mCols ? mRows : mCols );
+
+			a = (double*)System.Runtime.InteropServices.Marshal.AllocHGlobal(mCells * sizeof(double));
+			ipiv = (int*)System.Runtime.InteropServices.Marshal.AllocHGlobal(np * sizeof(int));
+			Module.cblas_dcopy(mCells, matrix.a, 1, a, 1);
+
+			Module.DGETRF(&m, &n, a, &m, ipiv, &info);
+			inf = info;
+		}
+
+		/// <summary>
+		/// The inverse of the factored matrix, with LAPACK routine DGETRI.
+		/// </summary>
+		/// <exception cref="NotSquareMatrixException">If the matrix is not square.</exception>
+		/// <exception cref="SingularMatrixException">If the matrix is singular.</exception>
+		unsafe public Matrix Inverse()
+		{
+			if ( mRows != mCols ) throw new NotSquareMatrixException("The matrix is not square.");
+			if ( inf != 0 ) throw new SingularMatrixException();
+
+			Matrix result = new Matrix(a, mRows, mCols);
+			int n = mRows, lwork = -1, info;
+			double size;
+
+			// The first call only asks for the best workspace size.
+			Module.DGETRI(&n, result.a, &n, ipiv, &size, &lwork, &info);
+			lwork = (int)size;
+			fixed (double* work = new double[lwork])
+			{
+				Module.DGETRI(&n, result.a, &n, ipiv, work, &lwork, &info);
+			}
+			return result;
+		}
+
+		/// <summary>
+		/// The product of U's diagonal, its sign changed once for every row swap.
+		/// </summary>
+		/// <exception cref="NotSquareMatrixException">If the matrix is not square.</exception>
+		unsafe public double Determinant()
+		{
+			if ( mRows != mCols ) throw new NotSquareMatrixException("The matrix is not square.");
+
+			double det = 1.0;
+			for ( int i = 0; i < np; i++ )
+			{
+				det *= a[i * (mRows + 1)];
+				if ( ipiv[i] != i + 1 ) det = -det;
+			}
+			return det;
+		}
 	}
 }

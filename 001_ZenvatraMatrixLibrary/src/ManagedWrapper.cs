@@ -1,5 +1,4 @@
 using System;
-using Microsoft.VisualC;
 
 namespace Zenvatra.MatrixLibrary
 {

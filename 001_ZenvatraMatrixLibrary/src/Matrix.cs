@@ -1154,5 +1154,191 @@ namespace Zenvatra.MatrixLibrary
 			}
 			return result;
 		}
+
+		/// <summary>
+		/// Constructs a zero-filled matrix of <paramref name="rows"/> by <paramref name="cols"/>.
+		/// </summary>
+		/// <exception cref="InvalidSizeException">If rows or cols is less than 1.</exception>
+		/// <exception cref="OutOfMemoryException">Unable to allocate storage.</exception>
+		public Matrix(int rows, int cols)
+		{
+			if (rows < 1 || cols < 1) throw new InvalidSizeException();
+			mRows = rows;
+			mCols = cols;
+			mCells = rows * cols;
+			a = (double*)Marshal.AllocHGlobal(mCells * sizeof(double));
+			if (a == null) throw new OutOfMemoryException();
+			for (int i = 0; i < mCells; i++) a[i] = 0.0;
+		}
+
+		/// <summary>
+		/// Constructs a copy of <paramref name="matrix"/>.
+		/// </summary>
+		public Matrix(Matrix matrix) : this(matrix.a, matrix.mRows, matrix.mCols)
+		{
+		}
+
+		/// <summary>
+		/// Constructs a matrix from a two-dimensional array, array[row, col].
+		/// </summary>
+		public Matrix(double[,] array) : this(array.GetLength(0), array.GetLength(1))
+		{
+			for (int row = 0; row < mRows; row++)
+				for (int col = 0; col < mCols; col++)
+					a[mRows * col + row] = array[row, col];
+		}
+
+		/// <summary>
+		/// Copies rows * cols column-major values from <paramref name="data"/>; the new matrix
+		/// shares no memory with it.
+		/// </summary>
+		internal Matrix(double* data, int rows, int cols) : this(rows, cols)
+		{
+			Module.cblas_dcopy(mCells, data, 1, a, 1);
+		}
+
+		/// <summary>
+		/// Restores a matrix written by <see cref="GetObjectData"/>.
+		/// </summary>
+		protected Matrix(SerializationInfo info, StreamingContext context)
+			: this(info.GetInt32("rows"), info.GetInt32("cols"))
+		{
+			Data = (double[])info.GetValue("data", typeof(double[]));
+		}
+
+		/// <summary>
+		/// Writes the size and the column-major values.
+		/// </summary>
+		public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
+		{
+			info.AddValue("rows", mRows);
+			info.AddValue("cols", mCols);
+			info.AddValue("data", Data);
+		}
+
+		/// <summary>
+		/// Gets or sets the element at <paramref name="row"/>, <paramref name="col"/>.
+		/// </summary>
+		/// <exception cref="IndexOutOfBoundsException">If the indices are outside the matrix.</exception>
+		public double this[int row, int col]
+		{
+			get
+			{
+				if (row < 0 || row >= mRows || col < 0 || col >= mCols) throw new IndexOutOfBoundsException();
+				return a[mRows * col + row];
+			}
+			set
+			{
+				if (row < 0 || row >= mRows || col < 0 || col >= mCols) throw new IndexOutOfBoundsException();
+				a[mRows * col + row] = value;
+			}
+		}
+
+		/// <summary>
+		/// Multiplies two matrices.
+		///
+		/// Uses BLAS routine "dgemm".
+		/// </summary>
+		/// <exception cref="SizeMismatchException">If the columns of matrix1 differ from the rows of matrix2.</exception>
+		public static Matrix operator *(Matrix matrix1, Matrix matrix2)
+		{
+			if (matrix1.mCols != matrix2.mRows) throw new SizeMismatchException();
+			int m = matrix1.mRows, n = matrix2.mCols, k = matrix1.mCols;
+			sbyte trans = (sbyte)'N';
+			double alpha = 1.0, beta = 0.0;
+			Matrix result = new Matrix(m, n);
+			Module.dgemm(&trans, &trans, &m, &n, &k, &alpha, matrix1.a, &m, matrix2.a, &k, &beta, result.a, &m);
+			return result;
+		}
+
+		/// <summary>
+		/// Multiplies a matrix by a vector; the result is a matrix of one column.
+		/// </summary>
+		/// <exception cref="SizeMismatchException">If the columns of the matrix differ from the length of the vector.</exception>
+		public static Matrix operator *(Matrix matrix, Vector vector)
+		{
+			return matrix * vector.ToMatrix();
+		}
+
+		/// <summary>
+		/// Computes the norm of the matrix with LAPACK routine "dlange".
+		/// </summary>
+		public double Norm(NormType type)
+		{
+			sbyte norm = (sbyte)"M1IF"[(int)type];
+			int m = mRows, n = mCols;
+			double[] work = new double[mRows];
+			fixed (double* w = work)
+			{
+				return Module.dlange(&norm, &m, &n, a, &m, w);
+			}
+		}
+
+		/// <summary>
+		/// Changes the size of the matrix, keeping the elements both sizes share and setting the
+		/// new ones to zero.
+		/// </summary>
+		/// <exception cref="InvalidSizeException">If rows or cols is less than 1.</exception>
+		public void Resize(int rows, int cols)
+		{
+			Matrix resized = new Matrix(rows, cols);
+			int minRows = Math.Min(rows, mRows);
+			for (int col = 0; col < Math.Min(cols, mCols); col++)
+				Module.cblas_dcopy(minRows, a + mRows * col, 1, resized.a + rows * col, 1);
+			Marshal.FreeHGlobal((IntPtr)a);
+			a = resized.a;
+			mRows = rows;
+			mCols = cols;
+			mCells = rows * cols;
+		}
+
+		/// <summary>
+		/// Reorders whole rows so that column <paramref name="col"/> is in the given order.
+		/// indices[i] is the original index of the row that now stands at i.
+		/// </summary>
+		/// <exception cref="IndexOutOfBoundsException">If col is outside the matrix.</exception>
+		public void SortRows(int col, SortOrder order, out int[] indices)
+		{
+			if (col < 0 || col >= mCols) throw new IndexOutOfBoundsException();
+			indices = SortedIndices(a + mRows * col, mRows, 1, order);
+			Matrix source = new Matrix(this);
+			for (int i = 0; i < mRows; i++)
+				Module.cblas_dcopy(mCols, source.a + indices[i], mRows, a + i, mRows);
+		}
+
+		/// <summary>
+		/// Reorders whole columns so that row <paramref name="row"/> is in the given order.
+		/// indices[i] is the original index of the column that now stands at i.
+		/// </summary>
+		/// <exception cref="IndexOutOfBoundsException">If row is outside the matrix.</exception>
+		public void SortCols(int row, SortOrder order, out int[] indices)
+		{
+			if (row < 0 || row >= mRows) throw new IndexOutOfBoundsException();
+			indices = SortedIndices(a + row, mCols, mRows, order);
+			Matrix source = new Matrix(this);
+			for (int i = 0; i < mCols; i++)
+				Module.cblas_dcopy(mRows, source.a + mRows * indices[i], 1, a + mRows * i, 1);
+		}
+
+		/// <summary>
+		/// Stable ordering of the count values taken step apart from keys.
+		/// </summary>
+		private static int[] SortedIndices(double* keys, int count, int step, SortOrder order)
+		{
+			double[] values = new double[count];
+			int[] indices = new int[count];
+			for (int i = 0; i < count; i++)
+			{
+				values[i] = keys[step * i];
+				indices[i] = i;
+			}
+			int sign = order == SortOrder.Descending ? -1 : 1;
+			Array.Sort(indices, (x, y) =>
+			{
+				int c = sign * values[x].CompareTo(values[y]);
+				return c != 0 ? c : x.CompareTo(y);
+			});
+			return indices;
+		}
 	}
 }

@@ -1,4 +1,5 @@
 using System;
+using System.Runtime.InteropServices;
 
 namespace Zenvatra.MatrixLibrary
 {
@@ -164,6 +165,64 @@ namespace Zenvatra.MatrixLibrary
 			}
 
 			return r + 1;
+		}
+
+		/// <summary>
+		/// Decomposes a copy of the matrix with LAPACK routine "dgesdd": U, S and VH.
+		/// </summary>
+		public SVD(Matrix matrix) : this(matrix, false)
+		{
+		}
+
+		/// <summary>
+		/// With <paramref name="valuesOnly"/> true only the singular values are computed (what
+		/// Matrix.Rank needs), and U, V and VH are null.
+		/// </summary>
+		public unsafe SVD(Matrix matrix, bool valuesOnly)
+		{
+			mRows = matrix.mRows;
+			mCols = matrix.mCols;
+			mCells = matrix.mCells;
+			int m = mRows, n = mCols, k = Math.Min(m, n), info, lwork = -1;
+			sbyte jobz = (sbyte)(valuesOnly ? 'N' : 'A');
+			double size;
+
+			s = (double*)Marshal.AllocHGlobal(k * sizeof(double));
+			if (!valuesOnly)
+			{
+				u = (double*)Marshal.AllocHGlobal(m * m * sizeof(double));
+				vt = (double*)Marshal.AllocHGlobal(n * n * sizeof(double));
+			}
+			Matrix copy = new Matrix(matrix);
+			int[] iwork = new int[8 * k];
+			fixed (int* iw = iwork)
+			{
+				// The first call only asks for the best workspace size.
+				Module.dgesdd(&jobz, &m, &n, copy.a, &m, s, u, &m, vt, &n, &size, &lwork, iw, &info);
+				lwork = (int)size;
+				fixed (double* work = new double[lwork])
+				{
+					Module.dgesdd(&jobz, &m, &n, copy.a, &m, s, u, &m, vt, &n, work, &lwork, iw, &info);
+				}
+			}
+			Marshal.FreeHGlobal((IntPtr)copy.a);
+			inf = info;
+		}
+
+		/// <summary>
+		/// Computes the pseudoinverse V * S⁺ * Uᵀ, inverting only the singular values above
+		/// |<paramref name="tolerance"/>|.
+		/// </summary>
+		public unsafe Matrix PseudoInverse(double tolerance)
+		{
+			int i;
+			double t = Math.Abs(tolerance);
+			Matrix u1 = U;
+			Matrix sp = new Matrix(mCols, u1.Cols);
+			for (i = 0; i < Math.Min(mRows, mCols); i++)
+				if (*(s + i) > t) sp[i, i] = 1.0 / *(s + i);
+
+			return V * sp * u1.Transpose();
 		}
 	}
 }

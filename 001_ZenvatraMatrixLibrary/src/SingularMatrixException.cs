@@ -7,6 +7,11 @@ namespace Zenvatra.MatrixLibrary
     /// </summary>
     public class SingularMatrixException : Zenvatra.MatrixLibrary.MatrixException
     {
+        public SingularMatrixException()
+            : base("The matrix is singular.")
+        {
+        }
+
         public SingularMatrixException(string message)
             : base(message)
         {

@@ -793,5 +793,94 @@ namespace Zenvatra.MatrixLibrary
 				a[i] = Math.Round(r.NextDouble() * range + lowerBound, decimals);
 
 		}
+
+		/// <summary>
+		/// Constructs a copy of <paramref name="vector"/>.
+		/// </summary>
+		public unsafe Vector(Vector vector) : this(vector.a, vector.mCells, 1)
+		{
+		}
+
+		/// <summary>
+		/// Restores a vector written by <see cref="GetObjectData"/>.
+		/// </summary>
+		protected unsafe Vector(SerializationInfo info, StreamingContext context)
+		{
+			double[] data = (double[])info.GetValue("data", typeof(double[]));
+			mCells = data.Length;
+			a = (double*)Marshal.AllocHGlobal(mCells * sizeof(double));
+			Data = data;
+		}
+
+		/// <summary>
+		/// Writes the values of the vector.
+		/// </summary>
+		public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
+		{
+			info.AddValue("data", Data);
+		}
+
+		/// <summary>
+		/// Changes the number of elements, keeping the leading values and setting new ones to zero.
+		/// </summary>
+		/// <exception cref="InvalidSizeException">When the new size is less than 1 or greater than <see cref="MatrixLibrary.Licensing.MaxSize" />.</exception>
+		public unsafe void Resize(int size)
+		{
+			if (size < 1 || size > Licensing.MaxSize) throw new InvalidSizeException();
+			double* na = (double*)Marshal.AllocHGlobal(size * sizeof(double));
+			if (na == null) throw new OutOfMemoryException();
+			int i;
+			for (i = 0; i < size; i++) na[i] = i < mCells ? a[i] : 0.0;
+			Marshal.FreeHGlobal((IntPtr)a);
+			a = na;
+			mCells = size;
+		}
+
+		/// <summary>
+		/// Applies op to each pair of elements of two vectors of the same length.
+		/// </summary>
+		private static unsafe Vector ElementWise(Vector vector1, Vector vector2, DoubleFunction2Dbl op)
+		{
+			if (vector1.mCells != vector2.mCells) throw new SizeMismatchException();
+			int i, size = vector1.mCells;
+			double* na = (double*)Marshal.AllocHGlobal(size * sizeof(double));
+			for (i = 0; i < size; i++) na[i] = op(vector1.a[i], vector2.a[i]);
+			return new Vector(na, size);
+		}
+
+		public static Vector operator +(Vector vector1, Vector vector2)
+		{
+			return ElementWise(vector1, vector2, (x, y) => x + y);
+		}
+
+		public static Vector operator -(Vector vector1, Vector vector2)
+		{
+			return ElementWise(vector1, vector2, (x, y) => x - y);
+		}
+
+		public static Vector operator *(Vector vector1, Vector vector2)
+		{
+			return ElementWise(vector1, vector2, (x, y) => x * y);
+		}
+
+		public static Vector operator /(Vector vector1, Vector vector2)
+		{
+			return ElementWise(vector1, vector2, (x, y) => x / y);
+		}
+
+		public static bool operator !=(Vector vector1, Vector vector2)
+		{
+			return !(vector1 == vector2);
+		}
+
+		/// <summary>
+		/// Computes the dot product of two vectors with BLAS routine "ddot".
+		/// </summary>
+		/// <exception cref="MatrixLibrary.SizeMismatchException">If the vectors have different sizes.</exception>
+		public static unsafe double DotProduct(Vector vector1, Vector vector2)
+		{
+			if (vector1.mCells != vector2.mCells) throw new SizeMismatchException();
+			return Module.cblas_ddot(vector1.mCells, vector1.a, 1, vector2.a, 1);
+		}
 	}
 }

@@ -269,5 +269,20 @@ namespace Zenvatra.MatrixLibrary
 					return new complex(-(Imag/(q*2)), -q);
 				}
 			}
+
+		/// <summary>
+		/// Restores a number written by <see cref="GetObjectData"/>.
+		/// </summary>
+		private complex(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context)
+		{
+			Real = info.GetDouble("Real");
+			Imag = info.GetDouble("Imag");
+		}
+
+		public void GetObjectData(System.Runtime.Serialization.SerializationInfo info, System.Runtime.Serialization.StreamingContext context)
+		{
+			info.AddValue("Real", Real);
+			info.AddValue("Imag", Imag);
+		}
 	}
 }
