@@ -464,5 +464,25 @@ namespace Zenvatra.MatrixLibrary
 				return inf == 0;
 			}
 		}
+
+		/// <summary>
+		/// Factors a copy of the matrix with LAPACK routine ZPOTRF, reading its lower triangle; the
+		/// matrix is left unchanged.
+		/// </summary>
+		/// <exception cref="NotSquareMatrixException">If the matrix is not square.</exception>
+		public unsafe CCholesky(CMatrix matrix)
+		{
+			if (matrix.mRows != matrix.mCols)
+			{
+				throw new NotSquareMatrixException("The matrix is not square.");
+			}
+			int size, info;
+			sbyte uplo = (sbyte)'L';
+			this.n = size = matrix.mRows;
+			this.a = (complex*)Marshal.AllocHGlobal(size * size * sizeof(complex));
+			Module.cblas_zcopy(size * size, matrix.a, 1, this.a, 1);
+			Module.zpotrf(&uplo, &size, (_MKL_Complex16*)this.a, &size, &info);
+			this.inf = info;
+		}
 	}
 }

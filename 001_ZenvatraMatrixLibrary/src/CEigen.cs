@@ -150,5 +150,56 @@ namespace Zenvatra.MatrixLibrary
                 return this.n;
             }
         }
+        /// <summary>
+        /// Balances with both permutation and scaling and keeps left and right eigenvectors.
+        /// </summary>
+        public CEigen(CMatrix matrix) : this(matrix, BalanceType.Both, true, true)
+        {
+        }
+        /// <summary>
+        /// Solves the eigenproblem of a copy of the matrix with LAPACK routine ZGEEVX; vl and vr
+        /// stay null when their eigenvectors are not asked for.
+        /// </summary>
+        /// <exception cref="NotSquareMatrixException">If the matrix is not square.</exception>
+        public unsafe CEigen(CMatrix matrix, BalanceType balance, bool leftEigenvectors, bool rightEigenvectors)
+        {
+            if (matrix.mRows != matrix.mCols)
+            {
+                throw new NotSquareMatrixException("The matrix is not square.");
+            }
+            int n, ilo, ihi, info, lwork = -1;
+            double abnrm;
+            this.n = n = matrix.mRows;
+            sbyte balanc = (sbyte)"NPSB"[(int)balance];
+            sbyte jobvl = (sbyte)(leftEigenvectors ? 'V' : 'N');
+            sbyte jobvr = (sbyte)(rightEigenvectors ? 'V' : 'N');
+            sbyte sense = (sbyte)'N';
+            complex size;
+            this.a = (complex*)System.Runtime.InteropServices.Marshal.AllocHGlobal(n * n * sizeof(complex));
+            this.w = (complex*)System.Runtime.InteropServices.Marshal.AllocHGlobal(n * sizeof(complex));
+            this.scale = (double*)System.Runtime.InteropServices.Marshal.AllocHGlobal(n * sizeof(double));
+            if (leftEigenvectors)
+            {
+                this.vl = (complex*)System.Runtime.InteropServices.Marshal.AllocHGlobal(n * n * sizeof(complex));
+            }
+            if (rightEigenvectors)
+            {
+                this.vr = (complex*)System.Runtime.InteropServices.Marshal.AllocHGlobal(n * n * sizeof(complex));
+            }
+            Module.cblas_zcopy(n * n, matrix.a, 1, this.a, 1);
+            fixed (double* rconde = new double[n])
+            fixed (double* rcondv = new double[n])
+            fixed (double* rwork = new double[2 * n])
+            {
+                // The first call only asks for the best workspace size.
+                Module.zgeevx(&balanc, &jobvl, &jobvr, &sense, &n, (_MKL_Complex16*)this.a, &n, (_MKL_Complex16*)this.w, (_MKL_Complex16*)this.vl, &n, (_MKL_Complex16*)this.vr, &n, &ilo, &ihi, this.scale, &abnrm, rconde, rcondv, (_MKL_Complex16*)&size, &lwork, rwork, &info);
+                lwork = (int)size.Real;
+                fixed (complex* work = new complex[lwork])
+                {
+                    Module.zgeevx(&balanc, &jobvl, &jobvr, &sense, &n, (_MKL_Complex16*)this.a, &n, (_MKL_Complex16*)this.w, (_MKL_Complex16*)this.vl, &n, (_MKL_Complex16*)this.vr, &n, &ilo, &ihi, this.scale, &abnrm, rconde, rcondv, (_MKL_Complex16*)work, &lwork, rwork, &info);
+                }
+            }
+            this.inf = info;
+        }
     }
 }

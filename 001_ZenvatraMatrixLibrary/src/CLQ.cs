@@ -42,5 +42,26 @@ namespace Zenvatra.MatrixLibrary
                 return result;
             }
         }
+        /// <summary>
+        /// Factors a copy of the matrix with LAPACK routine ZGELQF; the matrix is left unchanged.
+        /// </summary>
+        public unsafe CLQ(CMatrix matrix)
+        {
+            int m, n, info, lwork = -1;
+            this.mRows = m = matrix.mRows;
+            this.mCols = n = matrix.mCols;
+            this.mCells = matrix.mCells;
+            complex size;
+            this.a = (complex*)System.Runtime.InteropServices.Marshal.AllocHGlobal(this.mCells * sizeof(complex));
+            this.tau = (complex*)System.Runtime.InteropServices.Marshal.AllocHGlobal(System.Math.Min(m, n) * sizeof(complex));
+            Module.cblas_zcopy(this.mCells, matrix.a, 1, this.a, 1);
+            // The first call only asks for the best workspace size.
+            Module.zgelqf(&m, &n, (_MKL_Complex16*)this.a, &m, (_MKL_Complex16*)this.tau, (_MKL_Complex16*)&size, &lwork, &info);
+            lwork = (int)size.Real;
+            fixed (complex* work = new complex[lwork])
+            {
+                Module.zgelqf(&m, &n, (_MKL_Complex16*)this.a, &m, (_MKL_Complex16*)this.tau, (_MKL_Complex16*)work, &lwork, &info);
+            }
+        }
     }
 }

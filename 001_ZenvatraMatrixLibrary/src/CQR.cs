@@ -85,5 +85,35 @@ namespace Zenvatra.MatrixLibrary
                 return result;
             }
         }
+        /// <summary>
+        /// Factors a copy of the matrix with LAPACK routine ZGEQP3, every column free to pivot; the
+        /// matrix is left unchanged.
+        /// </summary>
+        public unsafe CQR(CMatrix matrix)
+        {
+            int m, n, info, lwork = -1;
+            this.mRows = m = matrix.mRows;
+            this.mCols = n = matrix.mCols;
+            this.mCells = matrix.mCells;
+            complex size;
+            this.a = (complex*)System.Runtime.InteropServices.Marshal.AllocHGlobal(this.mCells * sizeof(complex));
+            this.tau = (complex*)System.Runtime.InteropServices.Marshal.AllocHGlobal(Math.Min(m, n) * sizeof(complex));
+            this.jpvt = (int*)System.Runtime.InteropServices.Marshal.AllocHGlobal(n * sizeof(int));
+            Module.cblas_zcopy(this.mCells, matrix.a, 1, this.a, 1);
+            for (int i = 0; i < n; i++)
+            {
+                this.jpvt[i] = 0;
+            }
+            fixed (double* rwork = new double[2 * n])
+            {
+                // The first call only asks for the best workspace size.
+                Module.zgeqp3(&m, &n, (_MKL_Complex16*)this.a, &m, this.jpvt, (_MKL_Complex16*)this.tau, (_MKL_Complex16*)&size, &lwork, rwork, &info);
+                lwork = (int)size.Real;
+                fixed (complex* work = new complex[lwork])
+                {
+                    Module.zgeqp3(&m, &n, (_MKL_Complex16*)this.a, &m, this.jpvt, (_MKL_Complex16*)this.tau, (_MKL_Complex16*)work, &lwork, rwork, &info);
+                }
+            }
+        }
     }
 }

@@ -103,5 +103,35 @@ namespace Zenvatra.MatrixLibrary
                 return this.n;
             }
         }
+        /// <summary>
+        /// Solves the eigenproblem of a copy of the Hermitian matrix with LAPACK routine ZHEEV,
+        /// reading its lower triangle; a then holds the eigenvectors.
+        /// </summary>
+        /// <exception cref="NotSquareMatrixException">If the matrix is not square.</exception>
+        public unsafe CSymEigen(CMatrix matrix)
+        {
+            if (matrix.mRows != matrix.mCols)
+            {
+                throw new NotSquareMatrixException("The matrix is not square.");
+            }
+            int n, info, lwork = -1;
+            this.n = n = matrix.mRows;
+            sbyte jobz = (sbyte)'V', uplo = (sbyte)'L';
+            complex size;
+            this.a = (complex*)System.Runtime.InteropServices.Marshal.AllocHGlobal(n * n * sizeof(complex));
+            this.w = (double*)System.Runtime.InteropServices.Marshal.AllocHGlobal(n * sizeof(double));
+            Module.cblas_zcopy(n * n, matrix.a, 1, this.a, 1);
+            fixed (double* rwork = new double[System.Math.Max(1, 3 * n - 2)])
+            {
+                // The first call only asks for the best workspace size.
+                Module.zheev(&jobz, &uplo, &n, (_MKL_Complex16*)this.a, &n, this.w, (_MKL_Complex16*)&size, &lwork, rwork, &info);
+                lwork = (int)size.Real;
+                fixed (complex* work = new complex[lwork])
+                {
+                    Module.zheev(&jobz, &uplo, &n, (_MKL_Complex16*)this.a, &n, this.w, (_MKL_Complex16*)work, &lwork, rwork, &info);
+                }
+            }
+            this.inf = info;
+        }
     }
 }
