@@ -50,5 +50,20 @@ namespace Zenvatra.MatrixLibrary
                 return this.inf == 0;
             }
         }
+        /// <summary>
+        /// Factors a copy of the matrix with LAPACK routine dpotrf, using its lower triangle; the
+        /// matrix is left unchanged.
+        /// </summary>
+        /// <exception cref="NotSquareMatrixException">If the matrix is not square.</exception>
+        public unsafe Cholesky(Matrix matrix)
+        {
+            if (matrix.mRows != matrix.mCols) throw new NotSquareMatrixException("The matrix is not square.");
+            int size = this.n = matrix.mRows, info;
+            sbyte uplo = (sbyte)'L';
+            this.a = (double*)System.Runtime.InteropServices.Marshal.AllocHGlobal(matrix.mCells * sizeof(double));
+            Module.cblas_dcopy(matrix.mCells, matrix.a, 1, this.a, 1);
+            Module.dpotrf(&uplo, &size, this.a, &size, &info);
+            this.inf = info;
+        }
     }
 }

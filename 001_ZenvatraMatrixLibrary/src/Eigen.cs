@@ -1,4 +1,5 @@
 using System.Runtime.Serialization.Formatters.Binary;
+using System.Runtime.InteropServices;
 
 
 namespace Zenvatra.MatrixLibrary
@@ -78,22 +79,20 @@ namespace Zenvatra.MatrixLibrary
 				CVector result;
 	
 				double[] LeftEigenvector = new double[n];
+				int c = (wi[index] < 0.0 ? index - 1 : index);   // a pair: real part in column c, imaginary in c+1
 	
 				for (int j = 0; j < n; j++)
-					LeftEigenvector[j] = vl[index*n + j];
+					LeftEigenvector[j] = vl[c*n + j];
 
 				result = new CVector(n);
 
-				for (int i = 0, j = 1; i < n; i++, j++)
+				for (int i = 0; i < n; i++)
 				{	
-					if (wi[i] == 0.0) // real eigenvalue
+					if (wi[index] == 0.0) // real eigenvalue
 						result.a[i] = new complex(LeftEigenvector[i], 0.0);
 					else
-					{ // complex eigenvalue
-						result.a[i] = new complex(LeftEigenvector[i], LeftEigenvector[i + 1]);
-						result.a[j] = new complex(LeftEigenvector[i], -LeftEigenvector[i + 1]);
-						i++;
-						j++;
+					{ // complex eigenvalue; the partner with wi < 0 is the conjugate
+						result.a[i] = new complex(LeftEigenvector[i], (c == index ? 1.0 : -1.0) * vl[(c + 1)*n + i]);
 					}
 				}
 
@@ -113,22 +112,20 @@ namespace Zenvatra.MatrixLibrary
 			CVector result;
 	
 			double[] RightEigenvector = new double[n];
+			int c = (wi[index] < 0.0 ? index - 1 : index);   // a pair: real part in column c, imaginary in c+1
 	
 			for (int j = 0; j < n; j++)
-				RightEigenvector[j] = vr[index*n + j];
+				RightEigenvector[j] = vr[c*n + j];
 
 			result = new CVector(n);
 
-			for (int i = 0, j = 1; i < n; i++, j++)
+			for (int i = 0; i < n; i++)
 			{	
-				if (wi[i] == 0.0) // real eigenvalue
+				if (wi[index] == 0.0) // real eigenvalue
 					result.a[i] = new complex(RightEigenvector[i], 0.0);
 				else
-				{ // complex eigenvalue
-					result.a[i] = new complex(RightEigenvector[i], RightEigenvector[i + 1]);
-					result.a[j] = new complex(RightEigenvector[i], -RightEigenvector[i + 1]);
-					i++;
-					j++;
+				{ // complex eigenvalue; the partner with wi < 0 is the conjugate
+					result.a[i] = new complex(RightEigenvector[i], (c == index ? 1.0 : -1.0) * vr[(c + 1)*n + i]);
 				}
 			}
 
@@ -201,11 +198,12 @@ namespace Zenvatra.MatrixLibrary
 							column[k] = new complex(vector[k], 0);
 					else
 					{ // complex eigenvalue
-						for (int k = 0; k < n; k += 2)
+						for (int k = 0; k < n; k++)
 						{
-							column[k] = new complex(vector[k], vector[k + 1]);
-							column[k + 1] = new complex(vector[k], -vector[k + 1]);
+							column[k] = new complex(vector[k], vector[n + k]);
+							column[n + k] = new complex(vector[k], -vector[n + k]);
 						}
+						i++;
 					}
 				}
 
@@ -227,5 +225,50 @@ namespace Zenvatra.MatrixLibrary
 			get { return n; }
 		}
 
+		/// <summary>
+		/// Decomposes a copy of the matrix with LAPACK routine DGEEVX, balancing with both
+		/// permutation and scaling, with left and right eigenvectors.
+		/// </summary>
+		/// <exception cref="NotSquareMatrixException">If the matrix is not square.</exception>
+		public Eigen(Matrix matrix) : this(matrix, BalanceType.Both, true, true)
+		{
+		}
+
+		/// <summary>
+		/// Decomposes a copy of the matrix with LAPACK routine DGEEVX; the matrix is left unchanged.
+		/// vl or vr stays null when its eigenvectors are not asked for.
+		/// </summary>
+		/// <exception cref="NotSquareMatrixException">If the matrix is not square.</exception>
+		unsafe public Eigen(Matrix matrix, BalanceType balance, bool leftEigenvectors, bool rightEigenvectors)
+		{
+			if (matrix.mRows != matrix.mCols) throw new NotSquareMatrixException("The matrix is not square.");
+
+			int size = n = matrix.mRows, ldvl = 1, ldvr = 1, ilo, ihi, lwork = -1, info;
+			sbyte balanc = (sbyte)"NPSB"[(int)balance];      // None, Permute, Scale, Both
+			sbyte jobvl = (sbyte)(leftEigenvectors ? 'V' : 'N'), jobvr = (sbyte)(rightEigenvectors ? 'V' : 'N');
+			sbyte sense = (sbyte)'N';
+			double abnrm, wsize;
+
+			a = (double*)Marshal.AllocHGlobal(n * n * sizeof(double));
+			wr = (double*)Marshal.AllocHGlobal(n * sizeof(double));
+			wi = (double*)Marshal.AllocHGlobal(n * sizeof(double));
+			scale = (double*)Marshal.AllocHGlobal(n * sizeof(double));
+			if (leftEigenvectors) { vl = (double*)Marshal.AllocHGlobal(n * n * sizeof(double)); ldvl = n; }
+			if (rightEigenvectors) { vr = (double*)Marshal.AllocHGlobal(n * n * sizeof(double)); ldvr = n; }
+			Module.cblas_dcopy(n * n, matrix.a, 1, a, 1);
+
+			// With sense 'N' the condition numbers rconde, rcondv and iwork are not referenced.
+			fixed (double* rcond = new double[2 * n])
+			{
+				// The first call only asks for the best workspace size.
+				Module.dgeevx(&balanc, &jobvl, &jobvr, &sense, &size, a, &size, wr, wi, vl, &ldvl, vr, &ldvr, &ilo, &ihi, scale, &abnrm, rcond, rcond + n, &wsize, &lwork, null, &info);
+				lwork = (int)wsize;
+				fixed (double* work = new double[lwork])
+				{
+					Module.dgeevx(&balanc, &jobvl, &jobvr, &sense, &size, a, &size, wr, wi, vl, &ldvl, vr, &ldvr, &ilo, &ihi, scale, &abnrm, rcond, rcond + n, work, &lwork, null, &info);
+				}
+			}
+			inf = info;
+		}
 	}
 }

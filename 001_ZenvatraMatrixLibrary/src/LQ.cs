@@ -62,5 +62,30 @@ namespace Zenvatra.MatrixLibrary
 				return result;
 			}
 		}
+
+		/// <summary>
+		/// Factors a copy of the matrix with LAPACK routine DGELQF; the matrix is left unchanged.
+		/// </summary>
+		unsafe public LQ(Matrix matrix)
+		{
+			int m, n, info, lwork = -1;
+			double size;
+
+			mRows = m = matrix.mRows;
+			mCols = n = matrix.mCols;
+			mCells = matrix.mCells;
+
+			a = (double*)System.Runtime.InteropServices.Marshal.AllocHGlobal(mCells * sizeof(double));
+			tau = (double*)System.Runtime.InteropServices.Marshal.AllocHGlobal(( m <= n ? m : n ) * sizeof(double));
+			Module.cblas_dcopy(mCells, matrix.a, 1, a, 1);
+
+			// The first call only asks for the best workspace size.
+			Module.dgelqf(&m, &n, a, &m, tau, &size, &lwork, &info);
+			lwork = (int)size;
+			fixed (double* work = new double[lwork])
+			{
+				Module.dgelqf(&m, &n, a, &m, tau, work, &lwork, &info);
+			}
+		}
 	}
 }

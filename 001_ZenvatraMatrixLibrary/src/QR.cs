@@ -101,5 +101,34 @@ namespace Zenvatra.MatrixLibrary
 				return resultArray;
 			}
 		}
+
+		/// <summary>
+		/// Factors a copy of the matrix with LAPACK routine DGEQP3, every column free to pivot;
+		/// the matrix is left unchanged.
+		/// </summary>
+		public QR(Matrix matrix)
+		{
+			int  m, n, info, lwork = -1;
+			double  size;
+
+			mRows = m = matrix.mRows;
+			mCols = n = matrix.mCols;
+			mCells = matrix.mCells;
+
+			a = (double*)System.Runtime.InteropServices.Marshal.AllocHGlobal(mCells * sizeof(double));
+			tau = (double*)System.Runtime.InteropServices.Marshal.AllocHGlobal(Math.Min(m, n) * sizeof(double));
+			jpvt = (int*)System.Runtime.InteropServices.Marshal.AllocHGlobal(n * sizeof(int));
+			Module.cblas_dcopy(mCells, matrix.a, 1, a, 1);
+			for (int k = 0; k < n; ++k)
+				jpvt[k] = 0;
+
+			// The first call only asks for the best workspace size.
+			Module.dgeqp3(&m, &n, a, &m, jpvt, tau, &size, &lwork, &info);
+			lwork = (int)size;
+			fixed (double* work = new double[lwork])
+			{
+				Module.dgeqp3(&m, &n, a, &m, jpvt, tau, work, &lwork, &info);
+			}
+		}
 	}
 }

@@ -92,5 +92,30 @@ namespace Zenvatra.MatrixLibrary
 		}
 
 
+		/// <summary>
+		/// Decomposes a copy of the symmetric matrix with LAPACK routine "dsyev", reading its lower
+		/// triangle; afterwards a holds the eigenvectors. The matrix is left unchanged.
+		/// </summary>
+		/// <exception cref="NotSquareMatrixException">If the matrix is not square.</exception>
+		public unsafe SymEigen(Matrix matrix)
+		{
+			if (matrix.mRows != matrix.mCols) throw new NotSquareMatrixException("The matrix is not square.");
+			int size = n = matrix.mRows, info, lwork = -1;
+			sbyte jobz = (sbyte)'V', uplo = (sbyte)'L';
+			double wsize;
+
+			a = (double*)System.Runtime.InteropServices.Marshal.AllocHGlobal(n * n * sizeof(double));
+			w = (double*)System.Runtime.InteropServices.Marshal.AllocHGlobal(n * sizeof(double));
+			Module.cblas_dcopy(n * n, matrix.a, 1, a, 1);
+
+			// The first call only asks for the best workspace size.
+			Module.dsyev(&jobz, &uplo, &size, a, &size, w, &wsize, &lwork, &info);
+			lwork = (int)wsize;
+			fixed (double* work = new double[lwork])
+			{
+				Module.dsyev(&jobz, &uplo, &size, a, &size, w, work, &lwork, &info);
+			}
+			inf = info;
+		}
 	}
 }

@@ -49,7 +49,7 @@ namespace Zenvatra.MatrixLibrary
 	/// <summary>
 	/// Selects the scaling used by Vector.Normalize. MaximumOne divides by the entry with the
 	/// largest magnitude. UnitLength scales to Euclidean length 1. ZScores centers on the mean and
-	/// then scales to unit length.
+	/// then divides by the standard deviation.
 	/// </summary>
 	public enum NormalizeMode
 	{

@@ -645,9 +645,9 @@ namespace Zenvatra.MatrixLibrary
 						Module.cblas_dscal(mCells, m, a, 1);
 					}
 					break;
-				// Subtracting the mean and then dividing by the root of the sum of squares gives
-				// unit length, not unit standard deviation. For [1, 3], the mean is 2, giving [-1,
-				// 1], and the result is [-0.707, 0.707].
+				// Subtracts the mean and then divides by the population standard deviation,
+				// sqrt(sum of squares / n), as Matrix.NormalizeCols does. For [1, 3], the mean is 2,
+				// giving [-1, 1], whose standard deviation is 1, so the result is [-1, 1].
 				case NormalizeMode.ZScores:
 					s = 0.0;
 					for (i = 0; i < mCells; i++) s = a[i] + s;
@@ -665,7 +665,7 @@ namespace Zenvatra.MatrixLibrary
 					// A constant vector centers to all zeros and is left unscaled.
 					if (s != 0.0)
 					{
-						s = 1.0 / Math.Sqrt(s);
+						s = 1.0 / Math.Sqrt(s / mCells);
 						Module.cblas_dscal(mCells, s, a, 1);
 					}
 
