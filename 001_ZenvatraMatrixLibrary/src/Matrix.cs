@@ -1304,6 +1304,7 @@ namespace Zenvatra.MatrixLibrary
 			Matrix source = new Matrix(this);
 			for (int i = 0; i < mRows; i++)
 				Module.cblas_dcopy(mCols, source.a + indices[i], mRows, a + i, mRows);
+			Marshal.FreeHGlobal((IntPtr)source.a);
 		}
 
 		/// <summary>
@@ -1318,6 +1319,7 @@ namespace Zenvatra.MatrixLibrary
 			Matrix source = new Matrix(this);
 			for (int i = 0; i < mCols; i++)
 				Module.cblas_dcopy(mRows, source.a + mRows * indices[i], 1, a + mRows * i, 1);
+			Marshal.FreeHGlobal((IntPtr)source.a);
 		}
 
 		/// <summary>
