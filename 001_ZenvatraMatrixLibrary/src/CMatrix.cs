@@ -416,15 +416,23 @@ namespace Zenvatra.MatrixLibrary
         {
             Module.cblas_zcopy(this.mCells, data, 1, this.a, 1);
         }
-        protected CMatrix(SerializationInfo info, StreamingContext context) : this(info.GetInt32("rows"), info.GetInt32("cols"))
+        /// <summary>
+        /// Restores a matrix written by <see cref="GetObjectData"/>.
+        /// </summary>
+        unsafe protected CMatrix(SerializationInfo info, StreamingContext context) : this(info.GetInt32("rows"), info.GetInt32("cols"))
         {
-            this.Data = (complex[])info.GetValue("data", typeof(complex[]));
+            System.Runtime.InteropServices.Marshal.Copy((double[])info.GetValue("data", typeof(double[])), 0, (IntPtr)this.a, 2 * this.mCells);
         }
-        public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
+        /// <summary>
+        /// Writes the size and the column-major values as one double[], real then imaginary part.
+        /// </summary>
+        unsafe public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
         {
+            double[] data = new double[2 * this.mCells];
+            System.Runtime.InteropServices.Marshal.Copy((IntPtr)this.a, data, 0, data.Length);
             info.AddValue("rows", this.mRows);
             info.AddValue("cols", this.mCols);
-            info.AddValue("data", this.Data);
+            info.AddValue("data", data);
         }
         /// <exception cref="IndexOutOfBoundsException">If the indices are outside the matrix.</exception>
         unsafe public complex this[int row, int col]

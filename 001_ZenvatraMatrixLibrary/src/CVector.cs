@@ -352,14 +352,25 @@ namespace Zenvatra.MatrixLibrary
 			Module.cblas_zcopy(mCells, newa, step, a, 1);
 		}
 
-		protected CVector(SerializationInfo info, StreamingContext context)
-			: this((complex[])info.GetValue("data", typeof(complex[])))
+		/// <summary>
+		/// Restores a vector written by <see cref="GetObjectData"/>.
+		/// </summary>
+		unsafe protected CVector(SerializationInfo info, StreamingContext context)
 		{
+			double[] data = (double[])info.GetValue("data", typeof(double[]));
+			mCells = data.Length / 2;
+			a = (complex *)Marshal.AllocHGlobal(mCells * sizeof(complex));
+			Marshal.Copy(data, 0, (IntPtr)a, data.Length);
 		}
 
-		public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
+		/// <summary>
+		/// Writes the values as one double[], real then imaginary part of each element.
+		/// </summary>
+		unsafe public virtual void GetObjectData(SerializationInfo info, StreamingContext context)
 		{
-			info.AddValue("data", Data);
+			double[] data = new double[2 * mCells];
+			Marshal.Copy((IntPtr)a, data, 0, data.Length);
+			info.AddValue("data", data);
 		}
 
 		private static int CheckedSize(int size)

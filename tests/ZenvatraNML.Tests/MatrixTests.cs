@@ -2,6 +2,7 @@ using System;
 using System.ComponentModel;
 using System.IO;
 using System.Runtime.Serialization;
+using System.Runtime.Serialization.Formatters.Binary;
 using Xunit;
 using Zenvatra.MatrixLibrary;
 
@@ -241,18 +242,20 @@ namespace ZenvatraNML.Tests
 			Assert.Throws<SizeMismatchException>(() => u - v);
 		}
 
-		static T RoundTrip<T>(T value)
+		static T RoundTrip<T>(T value, bool binary)
 		{
-			var serializer = new DataContractSerializer(typeof(T), new[] { typeof(double[]), typeof(complex[]) });
 			using var stream = new MemoryStream();
-			serializer.WriteObject(stream, value);
+			var formatter = new BinaryFormatter();
+			var serializer = new DataContractSerializer(typeof(T), new[] { typeof(double[]), typeof(complex[]) });
+			if (binary) formatter.Serialize(stream, value); else serializer.WriteObject(stream, value);
 			stream.Position = 0;
-			return (T)serializer.ReadObject(stream);
+			return (T)(binary ? formatter.Deserialize(stream) : serializer.ReadObject(stream));
 		}
 
-		[Fact]
-		public void SerializationRoundTrip()
+		[Theory, InlineData(false), InlineData(true)]
+		public void SerializationRoundTrip(bool binary)
 		{
+			T RoundTrip<T>(T value) => MatrixTests.RoundTrip(value, binary);
 			Matrix a = M(new double[,] { { 1, 2, 3 }, { 4, 5, 6 } });
 			Assert.True(a == RoundTrip(a));
 			Vector v = a.Diagonal();
