@@ -246,7 +246,7 @@ namespace ZenvatraNML.Tests
 		{
 			using var stream = new MemoryStream();
 			var formatter = new BinaryFormatter();
-			var serializer = new DataContractSerializer(typeof(T), new[] { typeof(double[]), typeof(complex[]) });
+			var serializer = new DataContractSerializer(typeof(T), new[] { typeof(double[]) });
 			if (binary) formatter.Serialize(stream, value); else serializer.WriteObject(stream, value);
 			stream.Position = 0;
 			return (T)(binary ? formatter.Deserialize(stream) : serializer.ReadObject(stream));
