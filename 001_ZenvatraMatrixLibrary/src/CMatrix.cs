@@ -530,6 +530,10 @@ namespace Zenvatra.MatrixLibrary
         unsafe public bool IsEqual(CMatrix matrix, double tolerance)
         {
             double tol = Math.Abs(tolerance);
+            if (matrix.mRows != this.mRows || matrix.mCols != this.mCols)
+            {
+                return false;
+            }
             for (int i = 0; i < this.mCells; i++)
             {
                 if (Math.Abs(matrix.a[i].Real - this.a[i].Real) > tol || Math.Abs(matrix.a[i].Imag - this.a[i].Imag) > tol)

@@ -98,8 +98,10 @@ namespace Zenvatra.MatrixLibrary
 		//-----------------------------------------------------------
 		unsafe public static bool operator==(CVector vector1, CVector vector2)
 		{
-			// Vectors of different lengths are never equal. Otherwise the first unequal element
-			// ends the check.
+			// Two nulls are equal and exactly one null is unequal. Vectors of different lengths are
+			// never equal. Otherwise the first unequal element ends the check.
+			if ((object)vector1 == null || (object)vector2 == null)
+				return (object)vector1 == (object)vector2;
 			if (vector1.mCells != vector2.mCells)
 				return false;
 			

@@ -403,8 +403,12 @@ namespace Zenvatra.MatrixLibrary
 			// The sign of the tolerance is ignored, so -1e-9 behaves like 1e-9.
 			tol = Math.Abs(tolerance);
 
-			// Walks mCells of this matrix and reads the same offsets in the argument, so it
-			// assumes both matrices have the same shape.
+			// Matrices that are not the same size are not equal, as with the == operator.
+			if (matrix.mRows != mRows || matrix.mCols != mCols)
+			{
+				return false;
+			}
+
 			for (index = 0; index < mCells; ++index)
 			{
 				if (Math.Abs(doublePtr[index] - a[index]) > tol)

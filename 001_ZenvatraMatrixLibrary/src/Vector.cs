@@ -390,11 +390,13 @@ namespace Zenvatra.MatrixLibrary
 
 
 		/// <summary>
-		/// Equality compares the elements exactly. Vectors of different lengths are never equal,
-		/// and a NaN element makes two vectors unequal even to themselves.
+		/// Equality compares the elements exactly. Two nulls are equal and exactly one null is unequal.
+		/// Vectors of different lengths are never equal, and a NaN element makes two vectors unequal
+		/// even to themselves.
 		/// </summary>
 		public static unsafe bool operator ==(Vector vector1, Vector vector2)
 		{
+			if ((object)vector1 == null || (object)vector2 == null) return (object)vector1 == (object)vector2;
 			if (vector1.mCells != vector2.mCells) return false;
 
 			double* v1, v2;

@@ -55,6 +55,7 @@ namespace ZenvatraNML.Tests
 			Assert.Equal(new double[,] { { -1, -2 }, { -3, -4 } }, (-a).ToArray());
 			Assert.Equal(new double[,] { { 9 }, { 19 } }, (a * a.Diagonal()).ToArray());
 			Assert.True(a == new Matrix(a) && a != b);
+			Assert.False(a.IsEqual(M(new double[,] { { 1 }, { 3 } }), 1e9));
 		}
 
 		[Fact]
@@ -189,6 +190,7 @@ namespace ZenvatraNML.Tests
 			Assert.Equal(new double[] { 3, 2 }, (v / u).ToArray());
 			Assert.Equal(11, Vector.DotProduct(u, v));
 			Assert.True(u != v && u == new Vector(u));
+			Assert.True(u != null && !(null == u) && (Vector)null == null);
 			Vector three = A.Diagonal();
 			Assert.Throws<SizeMismatchException>(() => u + three);
 			Assert.Throws<SizeMismatchException>(() => u.DotProduct(three));
@@ -213,6 +215,7 @@ namespace ZenvatraNML.Tests
 			CMatrix id = new CMatrix(2, 2);
 			id[0, 0] = id[1, 1] = 1;
 			Assert.True(id.IsEqual(a * a.Inverse(), 1e-12));
+			Assert.False(a.IsEqual(new CMatrix(new complex[,] { { new complex(1, 1) }, { new complex(0, -1) } }), 1e9));
 			CLU lu = new CLU(a);
 			Assert.True(a.IsEqual(lu.P * lu.L * lu.U, 1e-12));
 			CMatrix tall = new CMatrix(new complex[,] { { 1, new complex(0, 2) }, { new complex(3, -1), 4 }, { 5, new complex(6, 1) } });
@@ -237,6 +240,7 @@ namespace ZenvatraNML.Tests
 			Assert.Equal(new complex[] { new complex(0, 1), new complex(1, 0) }, (u - new complex(1, 0)).ToArray());
 			Assert.Equal(new complex(1, -1), CVector.DotProduct(u, v));
 			Assert.True(u != v && u == new CVector(u));
+			Assert.True(u != null && !(null == u) && (CVector)null == null);
 			u.Resize(3);
 			Assert.Equal(new complex[] { new complex(1, 1), 2, 0 }, u.ToArray());
 			Assert.Throws<SizeMismatchException>(() => u - v);
