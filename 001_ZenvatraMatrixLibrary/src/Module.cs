@@ -2,59 +2,13 @@ using System.Runtime.InteropServices;
 using System.Security;
 
 /// <summary>
-/// Native entry points used by the library. These are the C runtime allocation and exception
-/// helpers, the OpenMP runtime helpers, and the BLAS/LAPACK routines from the Math Kernel Library.
-/// All of them use the cdecl calling convention.
+/// Native entry points used by the library: the BLAS and LAPACK routines of libblas.so.3 and
+/// liblapack.so.3. All of them use the cdecl calling convention. SuppressUnmanagedCodeSecurity
+/// skips the runtime's security stack walk on each native call, which lowers the cost of frequent
+/// calls into the numeric routines.
 /// </summary>
 internal class Module
 {
-	/// <summary>
-	/// SuppressUnmanagedCodeSecurity skips the runtime's security stack walk on each native call.
-	/// This lowers the cost of frequent calls into the numeric routines.
-	/// </summary>
-	[SuppressUnmanagedCodeSecurity]
-	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
-	public unsafe static extern void* @new(uint p0);
-
-	[SuppressUnmanagedCodeSecurity]
-	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
-	public unsafe static extern void delete(void* p0);
-	[SuppressUnmanagedCodeSecurity]
-	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
-	public unsafe static extern int __CxxRegisterExceptionObject(void* p0, void* p1);
-
-	[SuppressUnmanagedCodeSecurity]
-	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
-	public unsafe static extern void __CxxUnregisterExceptionObject(void* p0, int p1);
-
-	[SuppressUnmanagedCodeSecurity]
-	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
-	public unsafe static extern int __CxxDetectRethrow(void* p0);
-
-	[SuppressUnmanagedCodeSecurity]
-	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
-	public unsafe static extern int __CxxExceptionFilter(void* p0, void* p1, int p2, void* p3);
-
-	[SuppressUnmanagedCodeSecurity]
-	[DllImport("msvcrt", CallingConvention=CallingConvention.Cdecl)]
-	public unsafe static extern int __CxxQueryExceptionSize();
-
-	[SuppressUnmanagedCodeSecurity]
-	[DllImport("libiomp5md.dll", CallingConvention=CallingConvention.Cdecl)]
-	public unsafe static extern int _DllMainCRTStartup(void* p0, uint p1, void* p2);
-
-	[SuppressUnmanagedCodeSecurity]
-	[DllImport("libiomp5md.dll", CallingConvention=CallingConvention.Cdecl)]
-	public static extern void Sleep(uint p0);
-
-	[SuppressUnmanagedCodeSecurity]
-	[DllImport("libiomp5md.dll", CallingConvention=CallingConvention.Cdecl)]
-	public unsafe static extern int InterlockedExchange(int* p0, int p1);
-
-	[SuppressUnmanagedCodeSecurity]
-	[DllImport("libiomp5md.dll", CallingConvention=CallingConvention.Cdecl)]
-	public static extern uint GetCurrentThreadId();
-
 	/// <summary>
 	/// The LAPACK and BLAS Fortran-style routines take every argument by reference, including
 	/// sizes, leading dimensions and option characters. That is why the scalars here are pointers
@@ -293,14 +247,6 @@ internal class Module
 	[DllImport("liblapack.so.3", EntryPoint="dgetri_", CallingConvention=CallingConvention.Cdecl)]
 	public unsafe static extern void DGETRI(int* p0, double* p1, int* p2, int* p3, double* p4, int* p5, int* p6);
 	/// <summary>
-	/// Always returns 1, which reports a successful load for every reason code.
-	/// </summary>
-	public static unsafe int DllMain(HINSTANCE__* hModule, uint dwReason, void* lpvReserved)
-	{
-		return 1;
-	}
-
-	/// <summary>
 	/// Stood for the Visual C++ runtime's start-up of the unmanaged side. There is no such
 	/// runtime here; one harmless BLAS call loads the native library, so a missing BLAS surfaces
 	/// in ManagedWrapper.MInitialize's catch.
@@ -329,12 +275,4 @@ internal struct _MKL_Complex16
 {
 	public double real;
 	public double imag;
-}
-
-/// <summary>
-/// Opaque module handle that DllMain receives.
-/// </summary>
-internal struct HINSTANCE__
-{
-	public int unused;
 }
