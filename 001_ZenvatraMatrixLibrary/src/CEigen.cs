@@ -8,10 +8,10 @@ namespace Zenvatra.MatrixLibrary
     public class CEigen
     {
         int n;
-        private unsafe Zenvatra.MatrixLibrary.complex* a;
-        private unsafe Zenvatra.MatrixLibrary.complex* w;
-        private unsafe Zenvatra.MatrixLibrary.complex* vl;
-        private unsafe Zenvatra.MatrixLibrary.complex* vr;
+        private unsafe complex* a;
+        private unsafe complex* w;
+        private unsafe complex* vl;
+        private unsafe complex* vr;
         private unsafe double* scale;
         int inf;
         /// <summary>
@@ -21,7 +21,7 @@ namespace Zenvatra.MatrixLibrary
         {
             if (index >= 0 && index < this.n)
             {
-                Zenvatra.MatrixLibrary.complex result = this.w[index];
+                complex result = this.w[index];
                 return result;
             }
             else
@@ -33,7 +33,7 @@ namespace Zenvatra.MatrixLibrary
         {
             get
             {
-                return new Zenvatra.MatrixLibrary.CVector(this.w, this.n, 1);
+                return new CVector(this.w, this.n, 1);
             }
         }
         /// <summary>
@@ -50,7 +50,7 @@ namespace Zenvatra.MatrixLibrary
                 }
                 else
                 {
-                    CVector result = new Zenvatra.MatrixLibrary.CVector(this.vr + index * n, this.n, 1);
+                    CVector result = new CVector(this.vr + index * n, this.n, 1);
                     return result;
                 }
             }
@@ -69,7 +69,7 @@ namespace Zenvatra.MatrixLibrary
                 }
                 else
                 {
-                    Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.vr, this.n, this.n);
+                    CMatrix result = new CMatrix(this.vr, this.n, this.n);
                     return result;
                 }
             }
@@ -91,7 +91,7 @@ namespace Zenvatra.MatrixLibrary
                     }
                     else
                     {
-                        CVector result = new Zenvatra.MatrixLibrary.CVector(this.vl + index * n, this.n, 1);
+                        CVector result = new CVector(this.vl + index * n, this.n, 1);
                         return result;
                     }
                 }
@@ -111,7 +111,7 @@ namespace Zenvatra.MatrixLibrary
                 }
                 else
                 {
-                    Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.vl, this.n, this.n);
+                    CMatrix result = new CMatrix(this.vl, this.n, this.n);
                     return result;
                 }
             }
@@ -125,7 +125,7 @@ namespace Zenvatra.MatrixLibrary
             get
             {
                 int i;
-                CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.n, this.n);
+                CMatrix result = new CMatrix(this.n, this.n);
                 for (i = 0; i < this.n; i++)
                 {
                     result.a[(this.n + 1) * i] = w[i];

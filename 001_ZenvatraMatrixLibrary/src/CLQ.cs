@@ -5,8 +5,8 @@ namespace Zenvatra.MatrixLibrary
         int mRows;
         int mCols;
         int mCells;
-        private unsafe Zenvatra.MatrixLibrary.complex* a;
-        private unsafe Zenvatra.MatrixLibrary.complex* tau;
+        private unsafe complex* a;
+        private unsafe complex* tau;
         public int Rows
         {
             get
@@ -31,7 +31,7 @@ namespace Zenvatra.MatrixLibrary
             {
                 int i, j;
                 int n = (int)((this.mRows < this.mCols) ? this.mRows : this.mCols);
-                Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.mRows, n);
+                CMatrix result = new CMatrix(this.mRows, n);
                 for (i = 0; i < n; i++)
                 {
                     for (j = i; j < this.mRows; j++)

@@ -2,7 +2,7 @@ namespace Zenvatra.MatrixLibrary
 {
     public class CLU
     {
-        unsafe Zenvatra.MatrixLibrary.complex* a;
+        unsafe complex* a;
         unsafe int* ipiv;
         int mRows;
         int mCols;
@@ -33,11 +33,11 @@ namespace Zenvatra.MatrixLibrary
             {
                 int i, k, j;
                 complex* lower;
-                Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.mRows, this.np);
+                CMatrix result = new CMatrix(this.mRows, this.np);
                 lower = result.a;
                 for (i = 0; i < this.np; i++)
                 {
-                    lower[(this.mRows + 1) * i] = Zenvatra.MatrixLibrary.complex.One;
+                    lower[(this.mRows + 1) * i] = complex.One;
                     k = i + 1;
                     for (j = k; j < this.mRows; j++)
                     {
@@ -57,7 +57,7 @@ namespace Zenvatra.MatrixLibrary
             get
             {
                 int i, k;
-                Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.np, this.mCols);
+                CMatrix result = new CMatrix(this.np, this.mCols);
                 complex* upper = result.a;
                 for (i = 0; i < this.mCols; i++)
                 {
@@ -81,11 +81,11 @@ namespace Zenvatra.MatrixLibrary
             get
             {
                 int i;
-                CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.mRows, this.mRows);
+                CMatrix result = new CMatrix(this.mRows, this.mRows);
                 int[] piv = this.Pivots;
                 for (i = 0; i < this.mRows; i++)
                 {
-                    result.a[piv[i] + this.mRows * i] = Zenvatra.MatrixLibrary.complex.One;
+                    result.a[piv[i] + this.mRows * i] = complex.One;
                 }
                 return result;
             }

@@ -13,23 +13,23 @@ namespace Zenvatra.MatrixLibrary
         [NonSerialized]
         internal int mCells;
         [NonSerialized]
-        internal unsafe Zenvatra.MatrixLibrary.complex* a;
+        internal unsafe complex* a;
         /// <summary>
         /// The real matrix is converted to complex first, and then the complex product is used.
         /// </summary>
-        unsafe public static Zenvatra.MatrixLibrary.CMatrix operator *(Zenvatra.MatrixLibrary.CMatrix matrix1, Zenvatra.MatrixLibrary.Matrix matrix2)
+        unsafe public static CMatrix operator *(CMatrix matrix1, Matrix matrix2)
         {
             return matrix1 * matrix2.ToCMatrix();
         }
-        public static Zenvatra.MatrixLibrary.CMatrix operator *(Zenvatra.MatrixLibrary.complex scalar, Zenvatra.MatrixLibrary.CMatrix matrix)
+        public static CMatrix operator *(complex scalar, CMatrix matrix)
         {
-            Zenvatra.MatrixLibrary.complex num = scalar;
+            complex num = scalar;
             return matrix * num;
         }
         /// <summary>
         /// Returns the same instance, unlike Plus, which builds a new matrix.
         /// </summary>
-        public static Zenvatra.MatrixLibrary.CMatrix operator +(Zenvatra.MatrixLibrary.CMatrix matrix)
+        public static CMatrix operator +(CMatrix matrix)
         {
             return matrix;
         }
@@ -38,7 +38,7 @@ namespace Zenvatra.MatrixLibrary
         /// and every element must be exactly equal, with no tolerance (see IsEqual for a tolerant
         /// comparison).
         /// </summary>
-        unsafe public static bool op_Equality(Zenvatra.MatrixLibrary.CMatrix matrix1, Zenvatra.MatrixLibrary.CMatrix matrix2)
+        unsafe public static bool op_Equality(CMatrix matrix1, CMatrix matrix2)
         {
             if ((object)matrix1 == null && (object)matrix2 == null)
             {
@@ -68,13 +68,13 @@ namespace Zenvatra.MatrixLibrary
                 return false;
             }
         }
-        unsafe public static implicit operator complex[,](Zenvatra.MatrixLibrary.CMatrix matrix)
+        unsafe public static implicit operator complex[,](CMatrix matrix)
         {
             return matrix.ToArray();
         }
-        unsafe public static implicit operator Zenvatra.MatrixLibrary.CMatrix(complex[,] array)
+        unsafe public static implicit operator CMatrix(complex[,] array)
         {
-            return new Zenvatra.MatrixLibrary.CMatrix(array);
+            return new CMatrix(array);
         }
         /// <summary>
         /// Converts column-major storage into a [row, column] array.
@@ -98,9 +98,9 @@ namespace Zenvatra.MatrixLibrary
         /// Reads every second double starting at 0, which gives the real parts if complex is two
         /// doubles with the real part first. For 3 cells this reads doubles 0, 2 and 4.
         /// </summary>
-        unsafe public Zenvatra.MatrixLibrary.Matrix Real()
+        unsafe public Matrix Real()
         {
-            Zenvatra.MatrixLibrary.Matrix result = new Zenvatra.MatrixLibrary.Matrix(this.mRows, this.mCols);
+            Matrix result = new Matrix(this.mRows, this.mCols);
             Module.cblas_dcopy(this.mCells, ((double*)a), 2, ((double*)result.a), 1);
             return result;
         }
@@ -108,50 +108,50 @@ namespace Zenvatra.MatrixLibrary
         /// Uses the same stride of 2 but starts one double later, giving the imaginary parts:
         /// doubles 1, 3 and 5 for 3 cells.
         /// </summary>
-        unsafe public Zenvatra.MatrixLibrary.Matrix Imag()
+        unsafe public Matrix Imag()
         {
-            Zenvatra.MatrixLibrary.Matrix result = new Zenvatra.MatrixLibrary.Matrix(this.mRows, this.mCols);
+            Matrix result = new Matrix(this.mRows, this.mCols);
             Module.cblas_dcopy(this.mCells, ((double*)a) + 1, 2, ((double*)result.a), 1);
             return result;
         }
-        public static Zenvatra.MatrixLibrary.CMatrix Add(Zenvatra.MatrixLibrary.CMatrix matrix1, Zenvatra.MatrixLibrary.CMatrix matrix2)
+        public static CMatrix Add(CMatrix matrix1, CMatrix matrix2)
         {
             return matrix1 + matrix2;
         }
-        public static Zenvatra.MatrixLibrary.CMatrix Subtract(Zenvatra.MatrixLibrary.CMatrix matrix1, Zenvatra.MatrixLibrary.CMatrix matrix2)
+        public static CMatrix Subtract(CMatrix matrix1, CMatrix matrix2)
         {
             return matrix1 - matrix2;
         }
-        public static Zenvatra.MatrixLibrary.CMatrix Multiply(Zenvatra.MatrixLibrary.CMatrix matrix1, Zenvatra.MatrixLibrary.CMatrix matrix2)
+        public static CMatrix Multiply(CMatrix matrix1, CMatrix matrix2)
         {
             return matrix1 * matrix2;
         }
-        public static Zenvatra.MatrixLibrary.CMatrix Multiply(Zenvatra.MatrixLibrary.CMatrix matrix1, Zenvatra.MatrixLibrary.Matrix matrix2)
+        public static CMatrix Multiply(CMatrix matrix1, Matrix matrix2)
         {
             return matrix1 * matrix2;
         }
-        public static Zenvatra.MatrixLibrary.CMatrix Multiply(Zenvatra.MatrixLibrary.CMatrix matrix, Zenvatra.MatrixLibrary.CVector vector)
+        public static CMatrix Multiply(CMatrix matrix, CVector vector)
         {
             return matrix * vector;
         }
-        public static Zenvatra.MatrixLibrary.CMatrix Multiply(Zenvatra.MatrixLibrary.CMatrix matrix, Zenvatra.MatrixLibrary.complex scalar)
+        public static CMatrix Multiply(CMatrix matrix, complex scalar)
         {
-            Zenvatra.MatrixLibrary.complex num = scalar;
+            complex num = scalar;
             return matrix * num;
         }
-        public static Zenvatra.MatrixLibrary.CMatrix Negate(Zenvatra.MatrixLibrary.CMatrix matrix)
+        public static CMatrix Negate(CMatrix matrix)
         {
             return -matrix;
         }
-        public static Zenvatra.MatrixLibrary.CMatrix Plus(Zenvatra.MatrixLibrary.CMatrix matrix)
+        public static CMatrix Plus(CMatrix matrix)
         {
-            return new Zenvatra.MatrixLibrary.CMatrix(matrix);
+            return new CMatrix(matrix);
         }
         /// <summary>
         /// The tolerance is the largest absolute element times double epsilon (2.22e-16). A largest
         /// value of 1000 gives a tolerance of about 2.2e-13.
         /// </summary>
-        public bool IsEqual(Zenvatra.MatrixLibrary.CMatrix matrix)
+        public bool IsEqual(CMatrix matrix)
         {
             double diff = this.Norm(NormType.MaxAbsValue) * 2.220446049250313E-16;
             return this.IsEqual(matrix, diff);
@@ -227,7 +227,7 @@ namespace Zenvatra.MatrixLibrary
         }
         unsafe public virtual object Clone()
         {
-            return new Zenvatra.MatrixLibrary.CMatrix(this.a, this.mRows, this.mCols);
+            return new CMatrix(this.a, this.mRows, this.mCols);
         }
         /// <summary>
         /// Sums min(rows, cols) diagonal entries, stepping mRows+1 each time. A 3×2 matrix uses
@@ -252,25 +252,25 @@ namespace Zenvatra.MatrixLibrary
         /// i, lays it out as row i of the cols×rows result. For a 2×3 source, column 1 (elements 2
         /// and 3) goes to result elements 1 and 4.
         /// </summary>
-        unsafe public Zenvatra.MatrixLibrary.CMatrix Transpose()
+        unsafe public CMatrix Transpose()
         {
             int i;
-            Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.mCols, this.mRows);
+            CMatrix result = new CMatrix(this.mCols, this.mRows);
             for (i = 0; i < this.mCols; i++)
             {
                 Module.cblas_zcopy(this.mRows, a + this.mRows * i, 1, result.a + i, this.mCols);
             }
             return result;
         }
-        public Zenvatra.MatrixLibrary.CMatrix Times(Zenvatra.MatrixLibrary.CMatrix matrix)
+        public CMatrix Times(CMatrix matrix)
         {
             return this * matrix;
         }
-        public Zenvatra.MatrixLibrary.CMatrix Times(Zenvatra.MatrixLibrary.CVector vector)
+        public CMatrix Times(CVector vector)
         {
             return this * vector;
         }
-        public Zenvatra.MatrixLibrary.CMatrix Times(complex scalar)
+        public CMatrix Times(complex scalar)
         {
             complex num = scalar;
             return this * num;
@@ -279,33 +279,33 @@ namespace Zenvatra.MatrixLibrary
         /// Inverse and Determinant go through an LU factorisation, while PseudoInverse and Rank go
         /// through an SVD.
         /// </summary>
-        public Zenvatra.MatrixLibrary.CMatrix Inverse()
+        public CMatrix Inverse()
         {
-            return new Zenvatra.MatrixLibrary.CLU(this).Inverse();
+            return new CLU(this).Inverse();
         }
-        public Zenvatra.MatrixLibrary.CMatrix PseudoInverse()
+        public CMatrix PseudoInverse()
         {
-            return new Zenvatra.MatrixLibrary.CSVD(this).PseudoInverse();
+            return new CSVD(this).PseudoInverse();
         }
-        public Zenvatra.MatrixLibrary.CMatrix PseudoInverse(double tolerance)
+        public CMatrix PseudoInverse(double tolerance)
         {
-            return new Zenvatra.MatrixLibrary.CSVD(this).PseudoInverse(tolerance);
+            return new CSVD(this).PseudoInverse(tolerance);
         }
         /// <summary>
         /// The diagonal has min(rows, cols) elements, taken with stride mRows+1.
         /// </summary>
-        unsafe public Zenvatra.MatrixLibrary.CVector Diagonal()
+        unsafe public CVector Diagonal()
         {
             int min = (int)((this.mRows < this.mCols) ? this.mRows : this.mCols);
-            return new Zenvatra.MatrixLibrary.CVector(this.a, min, this.mRows + 1);
+            return new CVector(this.a, min, this.mRows + 1);
         }
         public int Rank()
         {
-            return new Zenvatra.MatrixLibrary.CSVD(this, true).Rank();
+            return new CSVD(this, true).Rank();
         }
         public complex Determinant()
         {
-            return new Zenvatra.MatrixLibrary.CLU(this).Determinant();
+            return new CLU(this).Determinant();
         }
         /// <summary>
         /// Works on a new matrix built from this one, passing every element through function in
@@ -315,7 +315,7 @@ namespace Zenvatra.MatrixLibrary
         {
             int i;
             complex* data;
-            Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this);
+            CMatrix result = new CMatrix(this);
             data = result.a;
             for (i = 0; i < this.mCells; i++)
             {
@@ -323,11 +323,11 @@ namespace Zenvatra.MatrixLibrary
             }
             return result;
         }
-        unsafe public Zenvatra.MatrixLibrary.CMatrix ApplyFunction(ComplexFunction2Cmp function, Zenvatra.MatrixLibrary.complex value2)
+        unsafe public CMatrix ApplyFunction(ComplexFunction2Cmp function, complex value2)
         {
             int i;
             complex* data;
-            Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this);
+            CMatrix result = new CMatrix(this);
             data = result.a;
             for (i = 0; i < this.mCells; i++)
             {
@@ -335,11 +335,11 @@ namespace Zenvatra.MatrixLibrary
             }
 			return result;
         }
-        unsafe public Zenvatra.MatrixLibrary.CMatrix ApplyFunction(ComplexFunction1Cmp1Int function, int value)
+        unsafe public CMatrix ApplyFunction(ComplexFunction1Cmp1Int function, int value)
         {
             int i;
             complex* data;
-            Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this);
+            CMatrix result = new CMatrix(this);
             data = result.a;
             for (i = 0; i < this.mCells; i++)
             {
@@ -351,11 +351,11 @@ namespace Zenvatra.MatrixLibrary
         /// Cell i lies at column i / mRows and row i % mRows, and the column is passed first. With
         /// 3 rows, cell 7 gives column 2, row 1.
         /// </summary>
-        unsafe public Zenvatra.MatrixLibrary.CMatrix ApplyFunction(ComplexFunction1Cmp2Int function)
+        unsafe public CMatrix ApplyFunction(ComplexFunction1Cmp2Int function)
         {
             int i;
             complex* data;
-            Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this);
+            CMatrix result = new CMatrix(this);
             data = result.a;
             for (i = 0; i < this.mCells; i++)
             {
@@ -369,11 +369,11 @@ namespace Zenvatra.MatrixLibrary
         /// Uses the same column-then-row indexes as the overload above, with value2 passed before
         /// them.
         /// </summary>
-        unsafe public Zenvatra.MatrixLibrary.CMatrix ApplyFunction(ComplexFunction2Cmp2Int function, Zenvatra.MatrixLibrary.complex value2)
+        unsafe public CMatrix ApplyFunction(ComplexFunction2Cmp2Int function, complex value2)
         {
             int i;
             complex* data;
-            Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this);
+            CMatrix result = new CMatrix(this);
             data = result.a;
             for (i = 0; i < this.mCells; i++)
             {

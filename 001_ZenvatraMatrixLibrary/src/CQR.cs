@@ -9,8 +9,8 @@ namespace Zenvatra.MatrixLibrary
         int mRows;
         int mCols;
         int mCells;
-        private unsafe Zenvatra.MatrixLibrary.complex* a;
-        private unsafe Zenvatra.MatrixLibrary.complex* tau;
+        private unsafe complex* a;
+        private unsafe complex* tau;
         private unsafe int* jpvt;
         public int Rows
         {
@@ -37,7 +37,7 @@ namespace Zenvatra.MatrixLibrary
                 int i, k;
                 int n = Math.Min(this.mRows, this.mCols);
                 int ln;
-                Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(n, this.mCols);
+                CMatrix result = new CMatrix(n, this.mCols);
                 for (i = 0; i < this.mCols; i++)
                 {
                     ln = Math.Min(i + 1, n);
@@ -58,7 +58,7 @@ namespace Zenvatra.MatrixLibrary
             get
             {
                 int i;
-                CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.mCols, this.mCols);
+                CMatrix result = new CMatrix(this.mCols, this.mCols);
                 for (i = 0; i < this.mCols; i++)
                 {
                     int row = jpvt[i] - 1;

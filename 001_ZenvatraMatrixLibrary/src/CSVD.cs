@@ -8,8 +8,8 @@ namespace Zenvatra.MatrixLibrary
         int mCells;
         int inf;
         private unsafe double* s;
-        private unsafe Zenvatra.MatrixLibrary.complex* u;
-        private unsafe Zenvatra.MatrixLibrary.complex* vt;
+        private unsafe complex* u;
+        private unsafe complex* vt;
         /// <summary>
         /// Null when U was not computed. Otherwise U has mRows rows and min(mRows, mCols) columns.
         /// </summary>
@@ -26,11 +26,11 @@ namespace Zenvatra.MatrixLibrary
                     CMatrix result;
                     if (this.mRows >= this.mCols)
                     {
-                        result = new Zenvatra.MatrixLibrary.CMatrix(this.u, this.mRows, this.mCols);
+                        result = new CMatrix(this.u, this.mRows, this.mCols);
                     }
                     else
                     {
-                        result = new Zenvatra.MatrixLibrary.CMatrix(this.u, this.mRows, this.mRows);
+                        result = new CMatrix(this.u, this.mRows, this.mRows);
                     }
                     return result;
                 }
@@ -48,7 +48,7 @@ namespace Zenvatra.MatrixLibrary
                 Matrix result;
                 if (this.mRows >= this.mCols)
                 {
-                    Matrix r1 = new Zenvatra.MatrixLibrary.Matrix(this.mCols, this.mCols);
+                    Matrix r1 = new Matrix(this.mCols, this.mCols);
                     for (i = 0; i < this.mCols; i++)
                     {
                         r1.a[(this.mCols + 1) * i]= s[i];
@@ -57,7 +57,7 @@ namespace Zenvatra.MatrixLibrary
                 }
                 else
                 {
-                    Matrix r2 = new Zenvatra.MatrixLibrary.Matrix(this.mRows, this.mCols);
+                    Matrix r2 = new Matrix(this.mRows, this.mCols);
                     for (i = 0; i < this.mRows; i++)
                     {
                         r2.a[(this.mRows + 1) * i] = s[i];
@@ -72,7 +72,7 @@ namespace Zenvatra.MatrixLibrary
             get
             {
                 int l = Math.Min(this.mRows, this.mCols);
-                return new Zenvatra.MatrixLibrary.Vector(this.s, l, 1);
+                return new Vector(this.s, l, 1);
             }
         }
         [System.Runtime.CompilerServices.IndexerName("SingularValue")]
@@ -104,7 +104,7 @@ namespace Zenvatra.MatrixLibrary
                 }
                 else
                 {
-                    CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.vt, this.mCols, this.mCols).Adjoint();
+                    CMatrix result = new CMatrix(this.vt, this.mCols, this.mCols).Adjoint();
                     return result;
                 }
             }
@@ -119,7 +119,7 @@ namespace Zenvatra.MatrixLibrary
                 }
                 else
                 {
-                    return new Zenvatra.MatrixLibrary.CMatrix(this.vt, this.mCols, this.mCols);
+                    return new CMatrix(this.vt, this.mCols, this.mCols);
                 }
             }
         }
@@ -135,7 +135,7 @@ namespace Zenvatra.MatrixLibrary
         /// epsilon. s[0] is the largest because LAPACK returns singular values in descending order.
         /// A 100×50 matrix with s[0]=10 gets a cutoff of about 2.2e-13.
         /// </summary>
-        unsafe public Zenvatra.MatrixLibrary.CMatrix PseudoInverse()
+        unsafe public CMatrix PseudoInverse()
         {
             double tol = Math.Max(this.mRows, this.mCols) * *(this.s) * 2.220446049250313E-16;
             return this.PseudoInverse(tol);

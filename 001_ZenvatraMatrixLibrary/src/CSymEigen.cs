@@ -7,7 +7,7 @@ namespace Zenvatra.MatrixLibrary
     public class CSymEigen
     {
         int n;
-        private unsafe Zenvatra.MatrixLibrary.complex* a;
+        private unsafe complex* a;
         private unsafe double* w;
         int inf;
         unsafe public double get_Eigenvalue(int index)
@@ -25,7 +25,7 @@ namespace Zenvatra.MatrixLibrary
         {
             get
             {
-                return new Zenvatra.MatrixLibrary.Vector(this.w, this.n, 1);
+                return new Vector(this.w, this.n, 1);
             }
         }
         public unsafe CMatrix Eigenvectors
@@ -38,7 +38,7 @@ namespace Zenvatra.MatrixLibrary
                 }
                 else
                 {
-                    Zenvatra.MatrixLibrary.CMatrix result = new Zenvatra.MatrixLibrary.CMatrix(this.a, this.n, this.n);
+                    CMatrix result = new CMatrix(this.a, this.n, this.n);
                     return result;
                 }
             }
@@ -60,7 +60,7 @@ namespace Zenvatra.MatrixLibrary
                     }
                     else
                     {
-                        CVector result = new Zenvatra.MatrixLibrary.CVector(this.a + this.n * index, this.n, 1);
+                        CVector result = new CVector(this.a + this.n * index, this.n, 1);
                         return result;
                     }
                 }
@@ -88,7 +88,7 @@ namespace Zenvatra.MatrixLibrary
             get
             {
                 int i;
-                Matrix result = new Zenvatra.MatrixLibrary.Matrix(this.n, this.n);
+                Matrix result = new Matrix(this.n, this.n);
                 for (i = 0; i < this.n; i++)
                 {
                     result.a[(this.n + 1) * i] = w[i];

@@ -31,7 +31,7 @@ namespace Zenvatra.MatrixLibrary
                 else
                 {
                     int i, j;
-                    Matrix result = new Zenvatra.MatrixLibrary.Matrix(this.n, this.n);
+                    Matrix result = new Matrix(this.n, this.n);
                     for (i = 0; i < this.n; i++)
                     {
                         for (j = 0; j <= i; j++)

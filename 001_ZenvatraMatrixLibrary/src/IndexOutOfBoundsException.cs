@@ -1,11 +1,9 @@
-using Zenvatra.MatrixLibrary;
-using System.Security.Permissions;
 namespace Zenvatra.MatrixLibrary
 {
     /// <summary>
     /// Derives from MatrixException, so catching that base type also catches this.
     /// </summary>
-    public class IndexOutOfBoundsException : Zenvatra.MatrixLibrary.MatrixException
+    public class IndexOutOfBoundsException : MatrixException
     {
         public IndexOutOfBoundsException()
             : base("Index out of bounds.")

@@ -1,8 +1,6 @@
-using Zenvatra.MatrixLibrary;
-using System.Security.Permissions;
 namespace Zenvatra.MatrixLibrary
 {
-    public class InvalidSizeException : Zenvatra.MatrixLibrary.MatrixException
+    public class InvalidSizeException : MatrixException
     {
         public InvalidSizeException()
             : base("Invalid size.")

@@ -1,9 +1,7 @@
 using System;
 
-using Math =  System.Math;
 using System.Runtime.InteropServices;
 using System.Runtime.Serialization;
-using Zenvatra.MatrixLibrary;
 
 namespace Zenvatra.MatrixLibrary
 {

@@ -1,5 +1,4 @@
 using System;
-using Zenvatra.MatrixLibrary;
 
 namespace Zenvatra.MatrixLibrary
 {

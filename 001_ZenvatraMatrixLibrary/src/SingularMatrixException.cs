@@ -1,11 +1,9 @@
-using Zenvatra.MatrixLibrary;
-using System.Security.Permissions;
 namespace Zenvatra.MatrixLibrary
 {
     /// <summary>
     /// Derives from MatrixException, so catching that base type also catches this.
     /// </summary>
-    public class SingularMatrixException : Zenvatra.MatrixLibrary.MatrixException
+    public class SingularMatrixException : MatrixException
     {
         public SingularMatrixException()
             : base("The matrix is singular.")
