@@ -37,66 +37,48 @@ namespace Zenvatra.MatrixLibrary
 
 		public static complex operator +(double a, complex b)
 		{
-			complex c = new complex();
-			c = new complex(b.Real + a, b.Imag);
-			return c;
+			return new complex(b.Real + a, b.Imag);
 		}
 
 		public static complex operator +(complex a, double b)
 		{
-			complex c = new complex();
-			c = new complex(a.Real + b, a.Imag);
-			return c;
+			return new complex(a.Real + b, a.Imag);
 		}
 
 		public static complex operator +(complex a, complex b)
 		{
-			complex c = new complex();
-			c = new complex(a.Real + b.Real, a.Imag + b.Imag);
-			return c;
+			return new complex(a.Real + b.Real, a.Imag + b.Imag);
 		}
 
 		public static complex operator -(double a, complex b)
 		{
-			complex c = new complex();
-			c = new complex(a - b.Real, -b.Imag);
-			return c;
+			return new complex(a - b.Real, -b.Imag);
 		}
 
 		public static complex operator -(complex a, double b)
 		{
-			complex c = new complex();
-			c = new complex(a.Real - b, a.Imag);
-			return c;
+			return new complex(a.Real - b, a.Imag);
 		}
 
 		public static complex operator -(complex a, complex b)
 		{
-			complex c = new complex();
-			c = new complex(a.Real - b.Real, a.Imag - b.Imag);
-			return c;
+			return new complex(a.Real - b.Real, a.Imag - b.Imag);
 		}
 
 		public static complex operator *(double a, complex b)
 		{
-			complex c = new complex();
-			c = new complex(b.Real * a, b.Imag * a);
-			return c;
+			return new complex(b.Real * a, b.Imag * a);
 		}
 
 		public static complex operator *(complex a, double b)
 		{
-			complex c = new complex();
-			c = new complex(a.Real * b, a.Imag * b);
-			return c;
+			return new complex(a.Real * b, a.Imag * b);
 		}
 
 		public static complex operator *(complex a, complex b)
 		{
-			complex c = new complex();
 			// (a+bi)(c+di) = (ac - bd) + (ad + bc)i.
-			c = new complex(a.Real * (b.Real) - a.Imag * (b.Imag), b.Imag * (a.Real) + a.Imag * (b.Real));
-			return c;
+			return new complex(a.Real * b.Real - a.Imag * b.Imag, b.Imag * a.Real + a.Imag * b.Real);
 		}
 
 		/// <summary>
@@ -104,9 +86,7 @@ namespace Zenvatra.MatrixLibrary
 		/// </summary>
 		public static complex operator /(complex a, double b)
 		{
-			complex c = new complex();
-			c = new complex(a.Real / b, a.Imag / b);
-			return c;
+			return new complex(a.Real / b, a.Imag / b);
 		}
 
 		public static complex operator +(complex a)
@@ -116,16 +96,12 @@ namespace Zenvatra.MatrixLibrary
 
 		public static complex operator -(complex a)
 		{
-			complex c = new complex();
-			c = new complex(-a.Real, -a.Imag);
-			return c;
+			return new complex(-a.Real, -a.Imag);
 		}
 
 		public static implicit operator complex(double a)
 		{
-			complex c = new complex();
-            c = new complex(a, 0);
-			return c;
+			return new complex(a, 0);
 		}
 
 		/// <summary>
@@ -147,81 +123,59 @@ namespace Zenvatra.MatrixLibrary
 
 		public static complex Add(complex a, double b)
 		{
-			complex c = new complex();
-			c = new complex(a.Real + b, a.Imag);
-			return c;
+			return new complex(a.Real + b, a.Imag);
 		}
 
 		public static complex Add(complex a, complex b)
 		{
-			complex c = new complex();
-			c = new complex(a.Real + b.Real, a.Imag + b.Imag);
-			return c;
+			return new complex(a.Real + b.Real, a.Imag + b.Imag);
 		}
 
 		public static complex Subtract(double a, complex b)
 		{
-			complex c = new complex();
-			c = new complex(a - b.Real, -b.Imag);
-			return c;
+			return new complex(a - b.Real, -b.Imag);
 		}
 
 		public static complex Subtract(complex a, double b)
 		{
-			complex c = new complex();
-			c = new complex(a.Real - b, a.Imag);
-			return c;
+			return new complex(a.Real - b, a.Imag);
 		}
 
 		public static complex Subtract(complex a, complex b)
 		{
-			complex c = new complex();
-			c = new complex(a.Real - b.Real, a.Imag - b.Imag);
-			return c;
+			return new complex(a.Real - b.Real, a.Imag - b.Imag);
 		}
 
 		public static complex Multiply(complex a, double b)
 		{
-			complex c = new complex();
-			c = new complex(a.Real * b, a.Imag * b);
-			return c;
+			return new complex(a.Real * b, a.Imag * b);
 		}
 
 		public static complex Multiply(complex a, complex b)
 		{
-			complex c = new complex();
-			c = new complex(a.Real * (b.Real) - a.Imag * (b.Imag), b.Imag * (a.Real) + a.Imag * (b.Real));
-			return c;
+			return new complex(a.Real * b.Real - a.Imag * b.Imag, b.Imag * a.Real + a.Imag * b.Real);
 		}
 
 		public static complex Divide(complex a, double b)
 		{
-			complex c = new complex();
-			c = new complex(a.Real / b, a.Imag / b);
-			return c;
+			return new complex(a.Real / b, a.Imag / b);
 		}
 
 		public static complex Negate(complex a)
 		{
-			complex c = new complex();
-			c = new complex(-a.Real, -a.Imag);
-			return c;
+			return new complex(-a.Real, -a.Imag);
 		}
 
 		public static complex FromDouble(double a)
 		{
-			complex c = new complex();
-			c = new complex(a, 0);
-			return c;
+			return new complex(a, 0);
 		}
 
 		#endregion
 
 		public complex Conjugate()
 		{
-			var result = new complex();
-			result = new complex(Real, -Imag);
-			return result;
+			return new complex(Real, -Imag);
 		}
 
 		/// <summary>
