@@ -21,8 +21,7 @@ namespace Zenvatra.MatrixLibrary
         {
             if (index >= 0 && index < this.n)
             {
-                complex result = this.w[index];
-                return result;
+                return this.w[index];
             }
             else
             {
@@ -50,8 +49,7 @@ namespace Zenvatra.MatrixLibrary
                 }
                 else
                 {
-                    CVector result = new CVector(this.vr + index * n, this.n, 1);
-                    return result;
+                    return new CVector(this.vr + index * n, this.n, 1);
                 }
             }
             else
@@ -69,8 +67,7 @@ namespace Zenvatra.MatrixLibrary
                 }
                 else
                 {
-                    CMatrix result = new CMatrix(this.vr, this.n, this.n);
-                    return result;
+                    return new CMatrix(this.vr, this.n, this.n);
                 }
             }
         }
@@ -91,8 +88,7 @@ namespace Zenvatra.MatrixLibrary
                     }
                     else
                     {
-                        CVector result = new CVector(this.vl + index * n, this.n, 1);
-                        return result;
+                        return new CVector(this.vl + index * n, this.n, 1);
                     }
                 }
                 else
@@ -111,8 +107,7 @@ namespace Zenvatra.MatrixLibrary
                 }
                 else
                 {
-                    CMatrix result = new CMatrix(this.vl, this.n, this.n);
-                    return result;
+                    return new CMatrix(this.vl, this.n, this.n);
                 }
             }
         }

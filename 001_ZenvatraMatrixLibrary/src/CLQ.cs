@@ -30,7 +30,7 @@ namespace Zenvatra.MatrixLibrary
             get
             {
                 int i, j;
-                int n = (int)((this.mRows < this.mCols) ? this.mRows : this.mCols);
+                int n = (this.mRows < this.mCols) ? this.mRows : this.mCols;
                 CMatrix result = new CMatrix(this.mRows, n);
                 for (i = 0; i < n; i++)
                 {

@@ -100,7 +100,6 @@ namespace Zenvatra.MatrixLibrary
             {
                 int i;
                 int[] result = new int[this.mRows];
-                result.Initialize();
                 for (i = 0; i < this.mRows; i++)
                 {
                     result[i] = i;
@@ -110,7 +109,7 @@ namespace Zenvatra.MatrixLibrary
                     int j = ipiv[i] - 1;
                     if (j != i)
                     {
-                        int d = (int)result[i];
+                        int d = result[i];
                         result[i] = result[j];
                         result[j] = d;
                     }

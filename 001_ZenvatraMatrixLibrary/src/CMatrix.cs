@@ -23,8 +23,7 @@ namespace Zenvatra.MatrixLibrary
         }
         public static CMatrix operator *(complex scalar, CMatrix matrix)
         {
-            complex num = scalar;
-            return matrix * num;
+            return matrix * scalar;
         }
         /// <summary>
         /// Returns the same instance, unlike Plus, which builds a new matrix.
@@ -83,13 +82,11 @@ namespace Zenvatra.MatrixLibrary
         {
             int i, j;
             complex[,] result = new complex[this.mRows, this.mCols];
-            result.Initialize();
             for (i = 0; i < this.mRows; i++)
             {
                 for (j = 0; j < this.mCols; j++)
                 {
-                    complex num = this.a[this.mRows * j + i];
-                    result[i, j] = num;
+                    result[i, j] = this.a[this.mRows * j + i];
                 }
             }
             return result;
@@ -136,8 +133,7 @@ namespace Zenvatra.MatrixLibrary
         }
         public static CMatrix Multiply(CMatrix matrix, complex scalar)
         {
-            complex num = scalar;
-            return matrix * num;
+            return matrix * scalar;
         }
         public static CMatrix Negate(CMatrix matrix)
         {
@@ -153,8 +149,8 @@ namespace Zenvatra.MatrixLibrary
         /// </summary>
         public bool IsEqual(CMatrix matrix)
         {
-            double diff = this.Norm(NormType.MaxAbsValue) * 2.220446049250313E-16;
-            return this.IsEqual(matrix, diff);
+            double tolerance = this.Norm(NormType.MaxAbsValue) * 2.220446049250313E-16;
+            return this.IsEqual(matrix, tolerance);
         }
         /// <summary>
         /// The getter returns a copy in column-major order. The setter writes mCells values, so the
@@ -166,7 +162,6 @@ namespace Zenvatra.MatrixLibrary
             {
                 int i;
                 complex[] result = new complex[this.mCells];
-                result.Initialize();
                 for (i = 0; i < this.mCells; i++)
                 {
                     result[i] = this.a[i];
@@ -219,7 +214,7 @@ namespace Zenvatra.MatrixLibrary
         /// </summary>
         public void FillRandom()
         {
-            this.FillRandom((double)((double)0), (double)((double)10));
+            this.FillRandom(0.0, 10.0);
         }
         public void FillRandom(double lowerBound, double upperBound)
         {
@@ -237,13 +232,11 @@ namespace Zenvatra.MatrixLibrary
         {
             int i;
             complex sum;
-            int l = (int)((this.mRows < this.mCols) ? this.mRows : this.mCols);
-            sum = default(complex);
-            sum = new complex(((double)0));
-            for (i = 0; i < l; i++)
+            int count = (this.mRows < this.mCols) ? this.mRows : this.mCols;
+            sum = new complex(0.0);
+            for (i = 0; i < count; i++)
             {
-                complex num2 = this.a[(this.mRows + 1) * i];
-                sum += num2;
+                sum += this.a[(this.mRows + 1) * i];
             }
             return sum;
         }
@@ -272,8 +265,7 @@ namespace Zenvatra.MatrixLibrary
         }
         public CMatrix Times(complex scalar)
         {
-            complex num = scalar;
-            return this * num;
+            return this * scalar;
         }
         /// <summary>
         /// Inverse and Determinant go through an LU factorisation, while PseudoInverse and Rank go
@@ -296,7 +288,7 @@ namespace Zenvatra.MatrixLibrary
         /// </summary>
         unsafe public CVector Diagonal()
         {
-            int min = (int)((this.mRows < this.mCols) ? this.mRows : this.mCols);
+            int min = (this.mRows < this.mCols) ? this.mRows : this.mCols;
             return new CVector(this.a, min, this.mRows + 1);
         }
         public int Rank()
@@ -359,9 +351,9 @@ namespace Zenvatra.MatrixLibrary
             data = result.a;
             for (i = 0; i < this.mCells; i++)
             {
-                int j = (int)(i / this.mRows);
-                int k = (int)(i % this.mRows);
-                data[i] = function(data[i], j, k);
+                int col = i / this.mRows;
+                int row = i % this.mRows;
+                data[i] = function(data[i], col, row);
             }
             return result;
         }
@@ -377,9 +369,9 @@ namespace Zenvatra.MatrixLibrary
             data = result.a;
             for (i = 0; i < this.mCells; i++)
             {
-                int j = (int)(i / this.mRows);
-                int k = (int)(i % this.mRows);
-                data[i] = function(data[i], value2, j, k);
+                int col = i / this.mRows;
+                int row = i % this.mRows;
+                data[i] = function(data[i], value2, col, row);
             }
             return result;
         }

@@ -62,8 +62,7 @@ namespace Zenvatra.MatrixLibrary
                 for (i = 0; i < this.mCols; i++)
                 {
                     int row = jpvt[i] - 1;
-                    complex item = complex.One;
-                    result[row, i] = item;
+                    result[row, i] = complex.One;
                 }
                 return result;
             }
@@ -77,7 +76,6 @@ namespace Zenvatra.MatrixLibrary
             {
                 int i;
                 int[] result = new int[this.mCols];
-                result.Initialize();
                 for (i = 0; i < this.mCols; i++)
                 {
                     result[i] = this.jpvt[i] - 1;

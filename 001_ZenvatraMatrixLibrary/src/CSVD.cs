@@ -48,21 +48,19 @@ namespace Zenvatra.MatrixLibrary
                 Matrix result;
                 if (this.mRows >= this.mCols)
                 {
-                    Matrix r1 = new Matrix(this.mCols, this.mCols);
+                    result = new Matrix(this.mCols, this.mCols);
                     for (i = 0; i < this.mCols; i++)
                     {
-                        r1.a[(this.mCols + 1) * i]= s[i];
+                        result.a[(this.mCols + 1) * i]= s[i];
                     }
-                    result = r1;
                 }
                 else
                 {
-                    Matrix r2 = new Matrix(this.mRows, this.mCols);
+                    result = new Matrix(this.mRows, this.mCols);
                     for (i = 0; i < this.mRows; i++)
                     {
-                        r2.a[(this.mRows + 1) * i] = s[i];
+                        result.a[(this.mRows + 1) * i] = s[i];
                     }
-                    result = r2;
                 }
                 return result;
             }
@@ -104,8 +102,7 @@ namespace Zenvatra.MatrixLibrary
                 }
                 else
                 {
-                    CMatrix result = new CMatrix(this.vt, this.mCols, this.mCols).Adjoint();
-                    return result;
+                    return new CMatrix(this.vt, this.mCols, this.mCols).Adjoint();
                 }
             }
         }
@@ -147,13 +144,12 @@ namespace Zenvatra.MatrixLibrary
         {
             if (this.inf != 0)
             {
-                return (int)(0);
+                return 0;
             }
             else
             {
                 double tol = Math.Max(this.mRows, this.mCols) * *(this.s) * 2.220446049250313E-16;
-                int result = this.Rank(tol);
-                return result;
+                return this.Rank(tol);
             }
         }
         /// <summary>
@@ -176,8 +172,7 @@ namespace Zenvatra.MatrixLibrary
                     break;
                 }
             }
-            int result = (int)((int)(i + 1));
-            return result;
+            return i + 1;
         }
         /// <summary>
         /// Decomposes a copy of the matrix with LAPACK routine "zgesdd": U, S and VH.

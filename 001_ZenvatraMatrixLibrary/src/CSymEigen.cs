@@ -38,8 +38,7 @@ namespace Zenvatra.MatrixLibrary
                 }
                 else
                 {
-                    CMatrix result = new CMatrix(this.a, this.n, this.n);
-                    return result;
+                    return new CMatrix(this.a, this.n, this.n);
                 }
             }
         }
@@ -60,8 +59,7 @@ namespace Zenvatra.MatrixLibrary
                     }
                     else
                     {
-                        CVector result = new CVector(this.a + this.n * index, this.n, 1);
-                        return result;
+                        return new CVector(this.a + this.n * index, this.n, 1);
                     }
                 }
                 else

@@ -41,7 +41,6 @@ namespace Zenvatra.MatrixLibrary
 				complex[]  result;
 
 				result = new complex[mCells];
-				result.Initialize();
 
 				for (int i = 0; i < mCells; i++)
 					result[i] = a[i];
@@ -115,8 +114,7 @@ namespace Zenvatra.MatrixLibrary
 		//-----------------------------------------------------------
 		public static CVector Add(CVector vector,complex scalar)
 		{
-			complex value = scalar;
-			return vector + value;
+			return vector + scalar;
 		}
 
 		//-----------------------------------------------------------
@@ -134,8 +132,7 @@ namespace Zenvatra.MatrixLibrary
 		//-----------------------------------------------------------
 		public static CVector Subtract(CVector vector,complex scalar)
 		{
-			complex value = scalar;
-			return vector - value;
+			return vector - scalar;
 		}
 
 		//-----------------------------------------------------------
@@ -147,8 +144,7 @@ namespace Zenvatra.MatrixLibrary
 		//-----------------------------------------------------------
 		public static CVector Multiply(CVector vector,complex scalar)
 		{
-			complex value = scalar;
-			return vector * value;
+			return vector * scalar;
 		}
 
 		//-----------------------------------------------------------
@@ -166,8 +162,7 @@ namespace Zenvatra.MatrixLibrary
 		//-----------------------------------------------------------
 		public static CVector Divide(CVector vector, complex scalar)
 		{
-			complex value = scalar;
-			return vector/value;
+			return vector / scalar;
 		}
 
 		//-----------------------------------------------------------
@@ -221,7 +216,6 @@ namespace Zenvatra.MatrixLibrary
 			complex[]  result;
 
 			result = new complex[mCells];
-			result.Initialize();
 
 			for (int i = 0; i < mCells; i++)
 				result[i] = a[i];

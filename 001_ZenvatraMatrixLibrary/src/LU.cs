@@ -52,7 +52,7 @@ namespace Zenvatra.MatrixLibrary
 
 				for ( i = 0; i < np; i++ )
 				{
-					result.a[i * (mRows + 1)] = (double)1.0;  // the diagonal elements are always 1.0
+					result.a[i * (mRows + 1)] = 1.0;  // the diagonal elements are always 1.0
 					j = i+1;
 					
 					while ( j < mRows )
@@ -143,14 +143,13 @@ namespace Zenvatra.MatrixLibrary
 					int i, j;
 
 					int[] ipivarray = new int[mRows];
-					ipivarray.Initialize();
 
 					for ( i = 0; i < mRows; i++ )
 						ipivarray[i] = i;                                       // an array containing numbers ordered from 0 to (mRows-1)
 					
 					for ( i = 0; i < np; i++ )
 					{
-						j = (int)ipiv[i] - 1;                            // Wherever the index equals 1 just continue
+						j = ipiv[i] - 1;                            // Wherever the index equals 1 just continue
 
 						if ( j != i ) 
 						{                                         // else transpose rows in the array according to row's indexes 
@@ -171,7 +170,7 @@ namespace Zenvatra.MatrixLibrary
 		{
 			get
 			{
-				return ( inf == 0 ? false : true );
+				return inf != 0;
 			}
 		}
 

@@ -557,7 +557,7 @@ namespace Zenvatra.MatrixLibrary
 		/// </summary>
 		/// <param name="vector">The other vector.</param>
 		/// <returns>The dot product of the two vectors.</returns>
-		/// <exception cref="InvalidVectorSizeException">If the vectors have different sizes.</exception>
+		/// <exception cref="SizeMismatchException">If the vectors have different sizes.</exception>
 		public double DotProduct(Vector vector)
 		{
 			return DotProduct(this, vector);
@@ -653,7 +653,7 @@ namespace Zenvatra.MatrixLibrary
 				case NormalizeMode.ZScores:
 					s = 0.0;
 					for (i = 0; i < mCells; i++) s = a[i] + s;
-					m = s / (double)mCells;
+					m = s / mCells;
 
 					for (i = 0; i < mCells; i++)
 						a[i] = a[i] - m;
