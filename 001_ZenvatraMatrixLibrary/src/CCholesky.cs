@@ -94,8 +94,6 @@ namespace Zenvatra.MatrixLibrary
 		/// </summary>
 		public unsafe bool Succeeded
 		{
-			// The bool is marshalled as a single byte for native callers.
-			[return: MarshalAs(UnmanagedType.U1)]
 			get
 			{
 				return inf == 0;

@@ -58,9 +58,7 @@ namespace Zenvatra.MatrixLibrary
 			if (index < 0 || index >= n)
 				throw new IndexOutOfBoundsException();
 
-			complex res = new complex(wr[index], wi[index]);
-                
-			return res;
+			return new complex(wr[index], wi[index]);
 		}
 
 		[System.Runtime.CompilerServices.IndexerName("LeftEigenvector")]
@@ -169,13 +167,13 @@ namespace Zenvatra.MatrixLibrary
 		{
 			get
 			{
-				CMatrix mymatrix = new CMatrix(n, n);
+				CMatrix result = new CMatrix(n, n);
 
 				// Column-major diagonal offsets step by n+1. For n = 3 they are 0, 4 and 8.
 				for (int index = 0; index < n; index++)
-					mymatrix.a[(n + 1)*index] = new complex(wr[index], wi[index]);
+					result.a[(n + 1)*index] = new complex(wr[index], wi[index]);
 
-				return mymatrix;
+				return result;
 			}
 		}
 

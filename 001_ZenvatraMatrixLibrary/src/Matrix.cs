@@ -210,7 +210,6 @@ namespace Zenvatra.MatrixLibrary
 		/// <param name="matrix1"> The first matrix </param>
 		/// <param name="matrix2"> The second matrix </param>
 		/// <returns> true if the matrices are identical, false otherwise.</returns>
-		[return : MarshalAs(UnmanagedType.U1)]
 		public static bool operator ==(Matrix matrix1, Matrix matrix2)
 		{
 			// The casts to object avoid recursing into this operator; two nulls compare equal.
@@ -258,7 +257,6 @@ namespace Zenvatra.MatrixLibrary
 		/// <param name="matrix1"> The first matrix </param>
 		/// <param name="matrix2"> The second matrix </param>
 		/// <returns> true if the matrices are different, false otherwise </returns>
-		[return : MarshalAs(UnmanagedType.U1)]
 		public static bool operator !=(Matrix matrix1, Matrix matrix2)
 		{
 			return !(matrix1 == matrix2);
@@ -373,7 +371,6 @@ namespace Zenvatra.MatrixLibrary
 		/// <param name="matrix"> The matrix for comparison </param>
 		/// <returns> true if the matrices are equal up to the specified tolerance,
 		/// false otherwise.</returns>
-		[return : MarshalAs(UnmanagedType.U1)]
 		public bool IsEqual(Matrix matrix)
 		{
 			// Tolerance is the largest absolute element times the double machine epsilon (2^-52).
@@ -390,7 +387,6 @@ namespace Zenvatra.MatrixLibrary
 		/// <param name="tolerance"> The tolerance </param>
 		/// <returns> true if the matrices are equal up to the specified tolerance,
 		/// false otherwise.</returns>
-		[return : MarshalAs(UnmanagedType.U1)]
 		public bool IsEqual(Matrix matrix, double tolerance)
 		{
 			int  index;
@@ -422,7 +418,6 @@ namespace Zenvatra.MatrixLibrary
 		/// Tests if the matrix is symmetrical.
 		/// </summary>
 		/// <returns> true if the matrix is symmetrical, false otherwise.</returns>
-		[return : MarshalAs(UnmanagedType.U1)]
 		public bool IsSymmetric()
 		{
 			if (mRows != mCols)
@@ -462,7 +457,6 @@ namespace Zenvatra.MatrixLibrary
 				// (1,0), (0,1), (1,1).
 				double[]  resultArray = new double[mCells];
 
-				resultArray.Initialize();
 				for (index = 0; index < mCells; ++index)
 				{
 					resultArray[index] = dataPtr[index];
@@ -518,10 +512,9 @@ namespace Zenvatra.MatrixLibrary
 		/// <value> true if the matrix is square (number of rows and columns are the same), false otherwise.</value>
 		public bool IsSquare
 		{
-			[return : MarshalAs(UnmanagedType.U1)]
 			get
 			{
-				return mRows == mCols ? true : false;
+				return mRows == mCols;
 			}
 		}
 
@@ -537,7 +530,6 @@ namespace Zenvatra.MatrixLibrary
 
 			double  [,]  resultArray = new double[mRows,mCols];
 
-			resultArray.Initialize();
 			doublePtr = a; // Pointer to the first matrix element
 
 			for (row = 0; row < mRows; ++row)
@@ -626,8 +618,8 @@ namespace Zenvatra.MatrixLibrary
 		/// </remarks>
 		public void SortRows()
 		{
-			int[]  intObject1;
-			SortRows(0, SortOrder.Ascending, out intObject1);
+			int[]  indices;
+			SortRows(0, SortOrder.Ascending, out indices);
 		}
 
 		/// <summary>
@@ -640,8 +632,8 @@ namespace Zenvatra.MatrixLibrary
 		/// </remarks>
 		public void SortRows(int col)
 		{
-			int[]  intObject1;
-			SortRows(col, SortOrder.Ascending, out intObject1);
+			int[]  indices;
+			SortRows(col, SortOrder.Ascending, out indices);
 		}
 
 		/// <summary>
@@ -655,8 +647,8 @@ namespace Zenvatra.MatrixLibrary
 		/// </remarks>
 		public void SortRows(int col, SortOrder order)
 		{
-			int[]  intObject1;
-			SortRows(col, order, out intObject1);
+			int[]  indices;
+			SortRows(col, order, out indices);
 		}
 
 		/// <summary>
@@ -665,18 +657,18 @@ namespace Zenvatra.MatrixLibrary
 		/// </summary>
 		public void SortCols()
 		{
-			int[]  intObject1;
-			SortCols(0, SortOrder.Ascending, out intObject1);
+			int[]  indices;
+			SortCols(0, SortOrder.Ascending, out indices);
 		}
 		public void SortCols(int row)
 		{
-			int[]  intObject1;
-			SortCols(row, SortOrder.Ascending, out intObject1);
+			int[]  indices;
+			SortCols(row, SortOrder.Ascending, out indices);
 		}
 		public void SortCols(int row, SortOrder order)
 		{
-			int[]  intObject1;
-			SortCols(row, order, out intObject1);
+			int[]  indices;
+			SortCols(row, order, out indices);
 		}
 
 		/// <summary>
@@ -886,10 +878,10 @@ namespace Zenvatra.MatrixLibrary
 		/// <exception cref="OperationFailedException">Thrown if the operation fails.</exception>
 		public Matrix PseudoInverse()
 		{
-			SVD  u = new SVD(this);
-			if (u.Succeeded)
+			SVD  svd = new SVD(this);
+			if (svd.Succeeded)
 			{
-				return u.PseudoInverse();
+				return svd.PseudoInverse();
 			}
 			else
 			{
@@ -904,10 +896,10 @@ namespace Zenvatra.MatrixLibrary
 		/// <exception cref="OperationFailedException">Thrown if the operation fails.</exception>
 		public Matrix PseudoInverse(double tolerance)
 		{
-			SVD  u = new SVD(this);
-			if (u.Succeeded)
+			SVD  svd = new SVD(this);
+			if (svd.Succeeded)
 			{
-				return u.PseudoInverse(tolerance);
+				return svd.PseudoInverse(tolerance);
 			}
 			else
 			{
@@ -925,16 +917,16 @@ namespace Zenvatra.MatrixLibrary
 		public Matrix Transpose()
 		{
 			int col;
-			Matrix  matrix1 = new Matrix(mCols, mRows);
+			Matrix  result = new Matrix(mCols, mRows);
 
 			for (col = 0; col < mCols; ++col)
 			{
 				// Each source column is contiguous; it is written as row col of the result, whose
 				// elements are mCols apart.
-				Module.cblas_dcopy(mRows, a + mRows*col, 1, matrix1.a + col, mCols);
+				Module.cblas_dcopy(mRows, a + mRows*col, 1, result.a + col, mCols);
 			}
 
-			return matrix1;
+			return result;
 		}
 
 		/// <summary>
@@ -1024,10 +1016,10 @@ namespace Zenvatra.MatrixLibrary
 		{
 			 // The true argument requests an SVD variant used only for the rank; its exact meaning
 			 // is defined by SVD.
-			 SVD  q = new SVD(this, true);
-			 if (q.Succeeded)
+			 SVD  svd = new SVD(this, true);
+			 if (svd.Succeeded)
 			 {
-				 return q.Rank();
+				 return svd.Rank();
 			 }
 			 throw new OperationFailedException("Operation failed.");
 		}

@@ -44,7 +44,7 @@ namespace Zenvatra.MatrixLibrary
 
 				// R is k x mCols with k = min(rows, cols), upper trapezoidal.
 				k = Math.Min(mRows, mCols);
-				Matrix  matrix1 = new Matrix(k, mCols);
+				Matrix  result = new Matrix(k, mCols);
 
 				for (col = 0; col < mCols; ++col)
 				{
@@ -53,11 +53,11 @@ namespace Zenvatra.MatrixLibrary
 					count = Math.Min(col + 1, k);
 					for (row = 0; row < count; ++row)
 					{
-						matrix1.a[k*col + row] = a[mRows*col + row];
+						result.a[k*col + row] = a[mRows*col + row];
 					}
 				}
 
-				return matrix1;
+				return result;
 			}
 		}
 
@@ -68,15 +68,15 @@ namespace Zenvatra.MatrixLibrary
 			{
 				int  k;
 
-				Matrix  matrix1 = new Matrix(mCols, mCols);
+				Matrix  result = new Matrix(mCols, mCols);
 				for (k = 0; k < mCols; ++k)
 				{
 					// Subtracting 1 converts the one-based pivot into a zero-based row index.
 					// Column k of P has its single 1 at the original column that was moved to
 					// position k.
-					matrix1[jpvt[k] - 1, k] = 1.0;
+					result[jpvt[k] - 1, k] = 1.0;
 				}
-				return matrix1;
+				return result;
 			}
 		}
 
@@ -88,13 +88,11 @@ namespace Zenvatra.MatrixLibrary
 				int  index;
 
 				int[]  resultArray = new int[mCols];
-				int*  intr = jpvt;
 
-				resultArray.Initialize();
 				for (index = 0; index < mCols; ++index)
 				{
 					// Returned pivots are zero-based, unlike the stored array.
-					resultArray[index] = intr[index] - 1;
+					resultArray[index] = jpvt[index] - 1;
 				}
 
 				return resultArray;
