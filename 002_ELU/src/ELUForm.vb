@@ -13,7 +13,7 @@ Public Class ELUForm
     ''' The key is opened for writing when the form is built, so the wizard needs write access to
     ''' HKLM\SOFTWARE before any window appears.
     ''' </summary>
-    Private tR As Microsoft.Win32.RegistryKey = LocalMachine.OpenSubKey("SOFTWARE", True).CreateSubKey("Zenvatra\ELU")
+    Private settingsKey As Microsoft.Win32.RegistryKey = LocalMachine.OpenSubKey("SOFTWARE", True).CreateSubKey("Zenvatra\ELU")
 
     <STAThread()> _
     Public Shared Sub Main()
@@ -28,11 +28,11 @@ Public Class ELUForm
 
         ' A missing value falls back to "C:\", so outDir is never empty on first run unless an
         ' empty string was stored.
-        targetPath = tR.GetValue("Target Path", "C:\")
+        targetPath = settingsKey.GetValue("Target Path", "C:\")
         txtTargetPath.Text = targetPath
         dirName = Path.GetDirectoryName(targetPath)
 
-        outDir = tR.GetValue("Out Dir", "C:\")
+        outDir = settingsKey.GetValue("Out Dir", "C:\")
         txtOutDir.Text = outDir
 
         WStep = 1
@@ -98,7 +98,7 @@ Public Class ELUForm
         txtTargetPath.Text = targetPath
 
         dirName = Path.GetDirectoryName(targetPath)
-        tR.SetValue("Target Path", targetPath)
+        settingsKey.SetValue("Target Path", targetPath)
 
         If outDir = "" Then
             Dim binDir As String = Path.GetDirectoryName(targetPath)
@@ -125,7 +125,7 @@ Public Class ELUForm
         outDir = FolderBrowserDialog1.SelectedPath
 
         txtOutDir.Text = outDir
-        tR.SetValue("Out Dir", outDir)
+        settingsKey.SetValue("Out Dir", outDir)
     End Sub
 
     Private Function CreateLicense() As Boolean

@@ -17,7 +17,6 @@ Module Module1
 
         ElseIf args(0) = "SITE" Then
             Try
-                Dim x As New System.Diagnostics.Process
                 ' Starting a URL goes through shell execution, which opens it in the default
                 ' browser.
                 System.Diagnostics.Process.Start("http://www.matrixvendor.example/")
@@ -27,7 +26,6 @@ Module Module1
 
         ElseIf args(0) = "BUYIT" Then
             Try
-                Dim x As New System.Diagnostics.Process
                 System.Diagnostics.Process.Start("http://www.matrixvendor.example/NET/buyit.htm")
             Catch ex As Exception
                 MsgBox(ex.Message)
