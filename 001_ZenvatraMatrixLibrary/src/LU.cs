@@ -46,7 +46,7 @@ namespace Zenvatra.MatrixLibrary
 			{	
 				Matrix result;
 				
-				int i, j, endofcolumninA;
+				int i, j, index;
 
 				result = new Matrix(mRows, np);
 
@@ -58,8 +58,8 @@ namespace Zenvatra.MatrixLibrary
 					while ( j < mRows )
 					{
 						// go deeper column-wise
-						endofcolumninA = mRows*i + j;
-						result.a[endofcolumninA] = a[endofcolumninA];
+						index = mRows*i + j;
+						result.a[index] = a[index];
 
 						j +=1;
 					}

@@ -683,7 +683,7 @@ namespace Zenvatra.MatrixLibrary
 			int  col, row, index1;
 			double  quotient;
 			double  cons;  // Constant value
-			int  rpt; // End of each row
+			int  rpt; // One past the end of the column
 			int  index2;
 			if (mode == NormalizeMode.MaximumOne)
 			{
